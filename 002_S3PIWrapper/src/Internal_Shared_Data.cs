@@ -1,0 +1,216 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Windows.Forms;
+
+using s3pi.Interfaces;
+
+namespace S3PIWrapper
+{
+    public class Internal_Shared_Data
+    {
+        #region Internal Shared Data
+        /// <summary>
+        /// CurrentPackage, resourceList and nameMapTest are static, so only one package is open per
+        /// process at a time.
+        /// </summary>
+        internal static IPackage CurrentPackage = null;//This is was used when the static filename is changed
+        internal static IResource nameMap = null;
+        internal static NameMapResource.NameMapResource nameMapTest;
+        internal static IList<IResourceIndexEntry> resourceList = null;
+        internal static string filename;
+        internal static string Filename
+        {
+            set
+            {
+                // Don't replace if passed the same name, otherwise delete current package and change name
+                if (filename != "")
+                {
+                    if (filename == value)
+                    {
+                        return;
+                    }
+                }
+
+                // The old package reference is dropped without being closed. Because of that,
+                // CurrentPackage is always null at the check below.
+                CurrentPackage = null;
+
+                if (CurrentPackage == null)
+                {
+                    filename = value;
+
+                    OnPackageFilenameChanged();
+                }
+            }
+
+            get
+            {
+                return filename;
+            }
+        }
+
+        internal static void OnPackageFilenameChanged()
+        {
+            if (Filename != null && Filename.Length > 0) // File name not empty
+            {
+                if (File.Exists(Filename)) // Open existing package with which was passed
+                {
+                    // The package is opened read-write. A path that does not exist leaves
+                    // CurrentPackage null.
+                    CurrentPackage = s3pi.Package.Package.OpenPackage(0, Filename, true);
+                }
+
+            }
+        }
+
+        internal static bool GetResources()
+        {
+            if (CurrentPackage != null)
+            {
+                // If no package is open, the previous resourceList is kept, so it can be stale.
+                resourceList = CurrentPackage.GetResourceList;
+            }
+
+            if (resourceList == null)
+            {
+                return false;
+            }
+
+            return true;
+        }
+
+        internal static Stream ExtractResource(ref S3PIWrapper.Public_Shared_Data.ResourceEntryType ResourceEntryIndex, Boolean AlwaysDefault)
+        {
+            s3pi.DefaultResource.DefaultResourceHandler drh = new s3pi.DefaultResource.DefaultResourceHandler();
+
+            // The cast throws if the entry is not an AResourceIndexEntry. Its result, like drh, is
+            // not used.
+            s3pi.Extensions.TGIN tgin = (s3pi.Extensions.TGIN)(s3pi.Interfaces.AResourceKey)(resourceList[ResourceEntryIndex.ResourceIndex] as s3pi.Interfaces.AResourceIndexEntry);
+
+            ResourceEntryIndex.Chunkoffset = resourceList[ResourceEntryIndex.ResourceIndex].Chunkoffset;
+            ResourceEntryIndex.Memsize = resourceList[ResourceEntryIndex.ResourceIndex].Memsize;
+            ResourceEntryIndex.Filesize = resourceList[ResourceEntryIndex.ResourceIndex].Filesize;
+
+            s3pi.Interfaces.IResource res = null;
+
+            try
+            {
+                // Lookup errors are shown in a message box and then swallowed, so callers only see
+                // a null return.
+                res = s3pi.WrapperDealer.WrapperDealer.GetResource(0, CurrentPackage, resourceList[ResourceEntryIndex.ResourceIndex], AlwaysDefault);
+            }
+            catch (Exception ex)
+            {
+                System.Windows.Forms.MessageBox.Show(ex.Message + "\n\n" + ex.StackTrace);
+            }
+
+            if (res != null)
+            {
+                return res.Stream;
+            }
+            else
+            {
+                return null;
+            }
+        }
+
+
+        internal static s3pi.Interfaces.IResource ExtractResource(IResourceIndexEntry rie, Boolean AlwaysDefault)
+        {
+            s3pi.DefaultResource.DefaultResourceHandler drh = new s3pi.DefaultResource.DefaultResourceHandler();
+
+            s3pi.Extensions.TGIN tgin = (s3pi.Extensions.TGIN)(s3pi.Interfaces.AResourceKey)(rie as s3pi.Interfaces.AResourceIndexEntry);
+
+            s3pi.Interfaces.IResource res = null;
+
+            try
+            {
+                // This overload always passes true and ignores AlwaysDefault.
+                res = s3pi.WrapperDealer.WrapperDealer.GetResource(0, CurrentPackage, rie, true);
+            }
+            catch (Exception ex)
+            {
+                System.Windows.Forms.MessageBox.Show(ex.Message + "\n\n" + ex.StackTrace);
+            }
+            if (res != null)
+            {
+                return res;
+            }
+            else
+            {
+                return null;
+            }
+        }
+
+        internal static s3pi.Interfaces.AResourceIndexEntry RetrieveResourceName(ref S3PIWrapper.Public_Shared_Data.ResourceEntryType ResourceEntryIndex)
+        {
+            s3pi.Interfaces.AResourceIndexEntry tgin = resourceList[ResourceEntryIndex.ResourceIndex] as s3pi.Interfaces.AResourceIndexEntry;
+            return tgin;
+        }
+
+        /// <summary>
+        /// The loop does not stop at the first match, so the last matching index wins. With no
+        /// match, ResourceIndex keeps its old value.
+        /// </summary>
+        internal static void FindResource(ref S3PIWrapper.Public_Shared_Data.ResourceEntryType ResourceEntryIndex)
+        {
+            int i = 0;
+            for (i = 0; i < resourceList.Count; i++)
+            {
+                s3pi.Interfaces.IResourceIndexEntry rie = resourceList[i];
+                if (rie.ResourceType == ResourceEntryIndex.ResourceType &&
+                    rie.ResourceGroup == ResourceEntryIndex.ResourceGroup &&
+                    rie.Instance == ResourceEntryIndex.ResourceInstance &&
+                    rie.Compressed == ResourceEntryIndex.ResourceCompressed &&
+                    rie.Unknown2 == ResourceEntryIndex.ResourceUnknown2)
+                {
+                    ResourceEntryIndex.ResourceIndex = i;
+                }
+            }
+        }
+
+        /// <summary>
+        /// This matches on the name in place of the instance. nameMapTest must exist: if the
+        /// package has no name map and none was loaded earlier, the indexer throws a
+        /// NullReferenceException.
+        /// </summary>
+        internal static void FindInstance(ref S3PIWrapper.Public_Shared_Data.ResourceEntryType ResourceEntryIndex)
+        {
+            int i = 0;
+            GetNameMapResource();
+
+            for (i = 0; i < resourceList.Count; i++)
+            {
+                s3pi.Interfaces.IResourceIndexEntry rie = resourceList[i];
+                if (rie.ResourceType == ResourceEntryIndex.ResourceType &&
+                    rie.ResourceGroup == ResourceEntryIndex.ResourceGroup &&
+                    rie.Compressed == ResourceEntryIndex.ResourceCompressed &&
+                    rie.Unknown2 == ResourceEntryIndex.ResourceUnknown2 &&
+                    nameMapTest.ContainsKey(rie.Instance) &&
+                    ResourceEntryIndex.ResourceName == nameMapTest[rie.Instance])
+                {
+                    ResourceEntryIndex.ResourceIndex = i;
+                    ResourceEntryIndex.ResourceInstance = rie.Instance;
+
+                }
+            }
+        }
+
+        internal static void GetNameMapResource()
+        {
+            s3pi.Interfaces.IPackage pkg = CurrentPackage;
+            string[] fieldNames = new string[] { "ResourceType" };
+            // Only the first entry of this resource type is read as the name map.
+            s3pi.Interfaces.TypedValue[] fieldValues = new s3pi.Interfaces.TypedValue[] { new s3pi.Interfaces.TypedValue(typeof(uint), (uint)0x0166038C) };
+            s3pi.Interfaces.IResourceIndexEntry rie = pkg.Find(fieldNames, fieldValues);
+            if (rie != null)
+            {
+                s3pi.Interfaces.IResource res = ExtractResource(rie, true);
+                // A null res from ExtractResource throws here.
+                nameMapTest = new NameMapResource.NameMapResource(0, res.Stream);
+            }
+        }
+        #endregion
+    }
+}

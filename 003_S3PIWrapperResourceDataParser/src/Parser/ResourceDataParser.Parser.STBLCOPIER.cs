@@ -1,0 +1,115 @@
+using System;
+using System.Collections.Generic;
+
+using System.IO;
+
+namespace S3PIWrapper.ResourceDataParser.Parser
+{
+    /// <summary>
+    /// Reads a string table into a private list that nothing outside reads; the language ID is
+    /// ignored.
+    /// </summary>
+    public class STBLCopier
+    {
+        List<_GENERIC_STBL_DATA_TYPE> _STBL_DATA = new List<_GENERIC_STBL_DATA_TYPE>();
+
+        public STBLCopier(MemoryStream DataStream, ushort _INSTALLER_LANG_ID)
+        {
+            if (DataStream == null)
+                return;
+            ReadSTBL(DataStream);
+        }
+
+        /// <summary>
+        /// Returns the position just past the written bytes, or 0 on failure.
+        /// </summary>
+        private uint UpdateData(byte[] data, uint offset, MemoryStream DataStream)
+        {
+
+            try
+            {
+
+                BinaryWriter writer = new BinaryWriter(DataStream);
+                writer.BaseStream.Seek(offset, SeekOrigin.Begin);
+                writer.Write(data, 0, data.Length);
+                return (uint)writer.BaseStream.Position;
+            }
+            catch (Exception e)
+            {
+                Console.WriteLine(e.Message + "\n\n" + e.StackTrace);
+                return 0;
+            }
+        }
+
+        /// <summary>
+        /// Returns null on failure; on a short read the tail of the array stays zero.
+        /// </summary>
+        private byte[] ReadData(uint offset, int length, MemoryStream DataStream)
+        {
+            try
+            {
+                byte[] _Data = new byte[length]; //put an attempt to dig the data out of the offset requested
+                BinaryReader reader = new BinaryReader(DataStream);
+                reader.BaseStream.Seek(offset, SeekOrigin.Begin);
+                reader.Read(_Data, 0, _Data.Length);
+
+                return _Data;
+            }
+            catch (Exception e)
+            {
+                Console.WriteLine(e.Message + "\n\n" + e.StackTrace);
+                return null;
+            }
+        }
+
+        /// <summary>
+        /// The header is 17 bytes: version (4), flag (1), two bytes, entry count (4) and six bytes.
+        /// Each entry follows as an 8-byte key, a 4-byte length and the text.
+        /// </summary>
+        private void ReadSTBL(MemoryStream DataStream)
+        {
+            try
+            {
+                uint CurrentStreamPosition = 0;
+                BinaryReader reader = new BinaryReader(DataStream);
+                reader.BaseStream.Seek(CurrentStreamPosition, SeekOrigin.Begin);
+
+                uint SECTION_001 = reader.ReadUInt32();//Version
+                byte SECTION_002 = reader.ReadByte();   //1=Compression Flag (0x10)
+                byte[] SECTION_003 = reader.ReadBytes(2);   //2=Unknown; Empty (0x00)
+                uint SECTION_004 = reader.ReadUInt32(); //3=Entries Count
+                byte[] SECTION_005 = reader.ReadBytes(6);   //6=Unknown; Empty (0x00)
+
+                _GENERIC_STBL_DATA_TYPE _GENERIC_STBL_DATA = new _GENERIC_STBL_DATA_TYPE();
+
+                for (int STBL_ENTRIES = 0; STBL_ENTRIES < SECTION_004; STBL_ENTRIES++)
+                {
+                    _GENERIC_STBL_DATA = new _GENERIC_STBL_DATA_TYPE();
+                    _GENERIC_STBL_DATA.GUID = reader.ReadUInt64(); //Key
+                    uint tmp = reader.ReadUInt32();//Length
+                    // Doubles the length to read that many chars, which relies on the reader's
+                    // default UTF-8 decoding seeing UTF-16 text as one char per byte plus a zero.
+                    // For example "this" has length 4, so 8 chars are read, and removing the zeros
+                    // leaves "this". Non-ASCII text does not survive this.
+                    uint STBL_ENTRY_LENGTH = (tmp) * 2; //The amount of chars you will read. i.e. "this" = 4, but there are four more hex 0x00 on the end - thus the length value is 8; Notice how all strings end on 0x00 in hex to determine the current string has ended?
+
+                    char[] HEXSTRING = new char[STBL_ENTRY_LENGTH];
+                    HEXSTRING = reader.ReadChars(HEXSTRING.Length);
+
+                    string TmpString = new string(HEXSTRING);
+                    // Removing every zero also removes any intended zero chars inside the text.
+                    TmpString = TmpString.Replace("\0", ""); //This determines the correct length of the string -> masively crucial ;)
+
+                    _GENERIC_STBL_DATA.TEXT = TmpString;
+
+                    _STBL_DATA.Add(_GENERIC_STBL_DATA);
+                }
+            }
+            catch (Exception e)
+            {
+                // A truncated table keeps the entries read before the failure.
+                Console.WriteLine(e.Message + "\n\n" + e.StackTrace);
+            }
+        }
+    }
+}
