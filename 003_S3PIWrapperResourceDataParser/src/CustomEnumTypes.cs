@@ -8,6 +8,7 @@ namespace S3PIWrapper.ResourceDataParser
     {
         Unknown = 0x000,
         English = 0x009,
+        ENG_US = 0x409,
         Czech = 0x405,
         Danish = 0x406,
         Dutch = 0x413,

@@ -3,7 +3,6 @@ using System.IO;
 using System.Collections.Generic;
 using System.Text;
 using Microsoft.VisualBasic;
-using S3PIDemoFE;
 using System.Windows.Forms;
 
 namespace S3PIWrapper.ResourceDataParser.Parser

@@ -3,6 +3,8 @@ using System.Collections.Generic;
 using S3PIWrapper.SimsGameData.DataTypes;
 using S3PIWrapper.SimsGameData.DataTypes.HelperTypes;
 using S3PIWrapper.SimsGameData.DataTypes.HelperTypes.KeyHelper;
+using PathStringHelper = S3PIWrapper.SimsGameData.DataTypes.HelperTypes.PathStringHelper;
+using ReleaseDateHelper = S3PIWrapper.SimsGameData.DataTypes.HelperTypes.ReleaseDateHelper;
 
 namespace S3PIWrapper.SimsGameData.Sims2
 {

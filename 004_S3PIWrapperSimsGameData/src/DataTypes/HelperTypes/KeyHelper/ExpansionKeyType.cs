@@ -25,6 +25,21 @@ namespace S3PIWrapper.SimsGameData.DataTypes.HelperTypes.KeyHelper
         /// <summary>
         /// Used for keys that fit none of the other kinds.
         /// </summary>
-        UnknownType       = 0x2004
+        UnknownType       = 0x2004,
+
+        /// <summary>
+        /// The base game counts as expansion number 0, so its lookup code is "EP0".
+        /// </summary>
+        Base              = ExpansionPackType,
+
+        /// <summary>
+        /// The key type the game catalogues give their base games and expansion packs.
+        /// </summary>
+        Sims2             = ExpansionPackType,
+
+        /// <summary>
+        /// The key type the game catalogues give their stuff packs.
+        /// </summary>
+        Sims2_StuffPacks  = StuffPackType
     }
 }

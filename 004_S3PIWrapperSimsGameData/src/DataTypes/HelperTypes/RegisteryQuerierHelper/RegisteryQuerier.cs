@@ -186,10 +186,10 @@ namespace S3PIWrapper.SimsGameData.DataTypes.HelperTypes.RegisteryQuerierHelper
             m_AssemblyName = "RegisteryQuerier";
             // Example: with an assembly Title of "Foo", the log name is "Foo_RegisteryQuerier" and
             // the log folder is "Foo_Logs".
-            m_ApplicationName = AssemblyInfo.Title + "_" + m_AssemblyName;
-            FileInfo assemblyInfo = new FileInfo(AssemblyInfo.Location);
+            m_ApplicationName = AssemblyInfo.Assembly_Title + "_" + m_AssemblyName;
+            FileInfo assemblyInfo = new FileInfo(AssemblyInfo.Assembly_Location);
             m_ApplicationPath = assemblyInfo.DirectoryName;
-            m_ApplicationLogPath = AssemblyInfo.Title + "_Logs";
+            m_ApplicationLogPath = AssemblyInfo.Assembly_Title + "_Logs";
 
             ConsoleLogger = new DebugConsoleControl.DebugConsoleControl(m_ApplicationName);
             
@@ -721,52 +721,52 @@ namespace S3PIWrapper.SimsGameData.DataTypes.HelperTypes.RegisteryQuerierHelper
             switch(langcode)
             {
                 case (1): //English
-                    return S3PIWrapper.ResourceDataParser.INSTALLER_LANG_ID.ENG;
+                    return S3PIWrapper.ResourceDataParser.INSTALLER_LANG_ID.English;
 
                 case (2):
                     return S3PIWrapper.ResourceDataParser.INSTALLER_LANG_ID.ENG_US;
 
                 case (3): //French
-                    return S3PIWrapper.ResourceDataParser.INSTALLER_LANG_ID.FRA_FR;
+                    return S3PIWrapper.ResourceDataParser.INSTALLER_LANG_ID.French;
 
                 case (4): //German
-                    return S3PIWrapper.ResourceDataParser.INSTALLER_LANG_ID.DEU_DE;
+                    return S3PIWrapper.ResourceDataParser.INSTALLER_LANG_ID.German;
                 
                 case (5): //Italian
-                    return S3PIWrapper.ResourceDataParser.INSTALLER_LANG_ID.ITA_IT;
+                    return S3PIWrapper.ResourceDataParser.INSTALLER_LANG_ID.Italian;
 
                 case (6): //Spanish
-                    return S3PIWrapper.ResourceDataParser.INSTALLER_LANG_ID.ESN_ES;
+                    return S3PIWrapper.ResourceDataParser.INSTALLER_LANG_ID.Spanish;
 
                 case (7): //Dutch
-                    return S3PIWrapper.ResourceDataParser.INSTALLER_LANG_ID.NLD_NL;
+                    return S3PIWrapper.ResourceDataParser.INSTALLER_LANG_ID.Dutch;
 
                 case (8): //Danish
-                    return S3PIWrapper.ResourceDataParser.INSTALLER_LANG_ID.DAN_DK;
+                    return S3PIWrapper.ResourceDataParser.INSTALLER_LANG_ID.Danish;
 
                 case (9): //Swedish
-                    return S3PIWrapper.ResourceDataParser.INSTALLER_LANG_ID.SVE_SE;
+                    return S3PIWrapper.ResourceDataParser.INSTALLER_LANG_ID.Swedish;
 
                 case (10): //Norwegian
-                    return S3PIWrapper.ResourceDataParser.INSTALLER_LANG_ID.NOR_NO;
+                    return S3PIWrapper.ResourceDataParser.INSTALLER_LANG_ID.Norwegian;
                     
                 case (11): //Finnish
-                    return S3PIWrapper.ResourceDataParser.INSTALLER_LANG_ID.FIN_FI;
+                    return S3PIWrapper.ResourceDataParser.INSTALLER_LANG_ID.Finnish;
 
                 case (12): //Hungarian
                     return S3PIWrapper.ResourceDataParser.INSTALLER_LANG_ID.ENG_US;
 
                 case(13): //Russian
-                    return S3PIWrapper.ResourceDataParser.INSTALLER_LANG_ID.RUS_RU;
+                    return S3PIWrapper.ResourceDataParser.INSTALLER_LANG_ID.Russian;
                     
                 case (14): //Portuguese
-                    return S3PIWrapper.ResourceDataParser.INSTALLER_LANG_ID.PTG_PT;
+                    return S3PIWrapper.ResourceDataParser.INSTALLER_LANG_ID.Portuguese_Standard;
 
                 case (15):
                     return S3PIWrapper.ResourceDataParser.INSTALLER_LANG_ID.ENG_US;
 
                 case (16): //Polish
-                    return S3PIWrapper.ResourceDataParser.INSTALLER_LANG_ID.PLK_PL;
+                    return S3PIWrapper.ResourceDataParser.INSTALLER_LANG_ID.Polish;
                 case (17):
                     return S3PIWrapper.ResourceDataParser.INSTALLER_LANG_ID.ENG_US;
 
@@ -780,7 +780,7 @@ namespace S3PIWrapper.SimsGameData.DataTypes.HelperTypes.RegisteryQuerierHelper
                     return S3PIWrapper.ResourceDataParser.INSTALLER_LANG_ID.ENG_US;
 
                 case (26): // CZE: Czech
-                    return S3PIWrapper.ResourceDataParser.INSTALLER_LANG_ID.CSY_CZ;
+                    return S3PIWrapper.ResourceDataParser.INSTALLER_LANG_ID.Czech;
 
 
                 default: //English

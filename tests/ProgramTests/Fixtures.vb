@@ -1,0 +1,77 @@
+Imports s3pi.Interfaces
+
+''' <summary>
+''' What the program tests share: a copy of the stub registry, packages made for a test, and a
+''' timer that closes the message boxes a test's path shows.
+''' </summary>
+Friend Module Fixtures
+
+    Private m_RegistryReady As Boolean = False
+
+    ''' <summary>The games' registry: a copy of stubs/registry, so the tracked files stay as they are.</summary>
+    Friend Sub UseStubRegistry()
+        If m_RegistryReady Then Return
+        Dim dir As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
+        While Not Directory.Exists(Path.Combine(dir.FullName, "stubs", "registry"))
+            dir = dir.Parent
+        End While
+        Dim source As String = Path.Combine(dir.FullName, "stubs", "registry")
+        Dim target As String = Path.Combine(Path.GetTempPath(), "registry-" & Guid.NewGuid().ToString("N"))
+        For Each file As String In Directory.GetFiles(source, "*", SearchOption.AllDirectories)
+            Dim copy As String = target & file.Substring(source.Length)
+            Directory.CreateDirectory(Path.GetDirectoryName(copy))
+            System.IO.File.Copy(file, copy)
+        Next
+        Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", target)
+        m_RegistryReady = True
+    End Sub
+
+    Friend Function NewFolder() As String
+        Dim folder As String = Path.Combine(Path.GetTempPath(), "pkgs-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(folder)
+        Return folder
+    End Function
+
+    ''' <summary>A package holding one entry of each type, every entry flagged 0x80 beforehand.</summary>
+    Friend Function MakePackage(ByVal file As String, ByVal ParamArray types() As UInteger) As String
+        Dim pkg As IPackage = s3pi.Package.Package.NewPackage(0)
+        For i As Integer = 0 To types.Length - 1
+            Dim rie As IResourceIndexEntry = pkg.AddResource(New AResource.TGIBlock(0, Nothing, types(i), 0, CULng(i + 1)), New MemoryStream(New Byte() {1, 2, 3}), False)
+            rie.EpFlags = CType(&H80, EPFlags)
+        Next
+        pkg.SaveAs(file)
+        Return file
+    End Function
+
+    ''' <summary>The EP flags byte of each entry of a package on disk, by resource type.</summary>
+    Friend Function FlagsOf(ByVal file As String) As Dictionary(Of UInteger, Byte)
+        Dim flags As New Dictionary(Of UInteger, Byte)
+        For Each rie As IResourceIndexEntry In s3pi.Package.Package.OpenPackage(0, file).GetResourceList
+            flags(rie.ResourceType) = CByte(rie.EpFlags)
+        Next
+        Return flags
+    End Function
+
+    ''' <summary>Runs action, closing each message box it shows; returns their captions.</summary>
+    Friend Function ClosingMessageBoxes(ByVal action As Action) As List(Of String)
+        Dim captions As New List(Of String)
+        Dim closer As New Timer()
+        closer.Interval = 100
+        AddHandler closer.Tick, Sub()
+                                    For Each open As Form In Application.OpenForms.Cast(Of Form)().ToList()
+                                        If open.GetType().Name = "MessageBoxForm" Then
+                                            captions.Add(open.Text)
+                                            open.Close()
+                                        End If
+                                    Next
+                                End Sub
+        closer.Start()
+        Try
+            action()
+        Finally
+            closer.Stop()
+        End Try
+        Return captions
+    End Function
+
+End Module
