@@ -302,8 +302,14 @@ Partial Public Class DebugConsoleControl
     End Sub
     Private Sub LogData(ByVal Message As String)
         DebugLogOuput.Items.Add(Message)
-        ' Every added row is scrolled into view whatever AutoScrollLogEntries is set to.
-        DebugLogOuput.Items(DebugLogOuput.Items.Count - 1).EnsureVisible()
+        ' Every added row is scrolled into view whatever AutoScrollLogEntries is set to. A list
+        ' that is not on screen can refuse to scroll (Mono throws for a row wider than the list);
+        ' the row is logged all the same.
+        Try
+            DebugLogOuput.Items(DebugLogOuput.Items.Count - 1).EnsureVisible()
+        Catch ex As Exception
+
+        End Try
     End Sub
     Private Sub DebugConsoleControl_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         AddHandler AutoColumnSizeTimer.Tick, AddressOf AutoColumnSizeTimer_Tick

@@ -241,7 +241,7 @@ namespace S3PIWrapper.EPCompatibilityTool
                                 // Only the low byte of BitFlags reaches the entry. Example: 0x1F0
                                 // is stored as 0xF0.
                                 rie.EpFlags = (EPFlags)(byte)BitFlags.Value;
-                                Console.WriteLine("Setting Arbitrary BitFlags: 0x" + Convert.ToUInt32(BitFlags).ToString("X4") + " on: " + Key.ToString());
+                                Console.WriteLine("Setting Arbitrary BitFlags: 0x" + BitFlags.Value.ToString("X4") + " on: " + Key.ToString());
                             }
                         }
                     }
@@ -313,7 +313,7 @@ namespace S3PIWrapper.EPCompatibilityTool
                                 rie.EpFlags = (EPFlags)(byte)BitFlags.Value;
                                 if (ControlToUpdate != null)
                                 {
-                                    ControlToUpdate.Text = "Setting Arbitrary BitFlags: 0x" + Convert.ToUInt32(BitFlags).ToString("X4") + " on: " + Key.ToString();
+                                    ControlToUpdate.Text = "Setting Arbitrary BitFlags: 0x" + BitFlags.Value.ToString("X4") + " on: " + Key.ToString();
                                 }
 
                                 if (FormToUpdate != null)
