@@ -686,13 +686,13 @@ namespace S3PIWrapper.SimsGameData.DataTypes.HelperTypes.RegisteryQuerierHelper
                             
                             // A missing InstallLocation yields null here, not "unknown", so the
                             // game still counts as installed.
-                            return (String)Registry.GetValue(REGKEY_UNINSTALL_32BIT + GAME_UNINSTALL_PRODUCT_CODE, REGKEY_INSTALLLOCATIONKEY, false);
+                            return Registry.GetValue(REGKEY_UNINSTALL_32BIT + GAME_UNINSTALL_PRODUCT_CODE, REGKEY_INSTALLLOCATIONKEY, false) as String;
                         case "x64":
 
-                            return (String)Registry.GetValue(REGKEY_UNINSTALL_64BIT + GAME_UNINSTALL_PRODUCT_CODE, REGKEY_INSTALLLOCATIONKEY, false);
+                            return Registry.GetValue(REGKEY_UNINSTALL_64BIT + GAME_UNINSTALL_PRODUCT_CODE, REGKEY_INSTALLLOCATIONKEY, false) as String;
                         case "AMD64":
                            
-                            return (String)Registry.GetValue(REGKEY_UNINSTALL_64BIT + GAME_UNINSTALL_PRODUCT_CODE, REGKEY_INSTALLLOCATIONKEY, false);
+                            return Registry.GetValue(REGKEY_UNINSTALL_64BIT + GAME_UNINSTALL_PRODUCT_CODE, REGKEY_INSTALLLOCATIONKEY, false) as String;
 
                         default:
                             //An error occured return and pass a N/A value for the game path.
