@@ -302,14 +302,12 @@ Partial Public Class DebugConsoleControl
     End Sub
     Private Sub LogData(ByVal Message As String)
         DebugLogOuput.Items.Add(Message)
-        ' Every added row is scrolled into view whatever AutoScrollLogEntries is set to. A list
-        ' that is not on screen can refuse to scroll (Mono throws for a row wider than the list);
-        ' the row is logged all the same.
-        Try
+        ' Every added row is scrolled into view whatever AutoScrollLogEntries is set to, once the
+        ' list has a window. A list that was never shown has none, and Mono would make one (from
+        ' whatever thread logs, the finalizer's too) only to fail scrolling it.
+        If DebugLogOuput.IsHandleCreated Then
             DebugLogOuput.Items(DebugLogOuput.Items.Count - 1).EnsureVisible()
-        Catch ex As Exception
-
-        End Try
+        End If
     End Sub
     Private Sub DebugConsoleControl_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         AddHandler AutoColumnSizeTimer.Tick, AddressOf AutoColumnSizeTimer_Tick

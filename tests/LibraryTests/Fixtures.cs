@@ -2,6 +2,9 @@ using System;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
+using System.Runtime.ExceptionServices;
+using System.Threading;
+using System.Collections.Concurrent;
 using System.Windows.Forms;
 
 [assembly: Xunit.CollectionBehavior(DisableTestParallelization = true)]
@@ -15,6 +18,33 @@ namespace LibraryTests
     internal static class Fixtures
     {
         private static bool registryReady;
+        private static readonly BlockingCollection<Action> uiWork = new BlockingCollection<Action>();
+
+        /// <summary>
+        /// Runs action on the one thread that makes every control of the tests: Mono's X11 driver
+        /// must not be entered from two threads.
+        /// </summary>
+        internal static void OnUiThread(Action action)
+        {
+            lock (uiWork)
+            {
+                if (uiThread == null)
+                {
+                    uiThread = new Thread(() => { foreach (Action work in uiWork.GetConsumingEnumerable()) work(); }) { IsBackground = true };
+                    uiThread.SetApartmentState(ApartmentState.STA);
+                    uiThread.Start();
+                }
+            }
+            ExceptionDispatchInfo error = null;
+            using (ManualResetEventSlim done = new ManualResetEventSlim())
+            {
+                uiWork.Add(() => { try { action(); } catch (Exception e) { error = ExceptionDispatchInfo.Capture(e); } finally { done.Set(); } });
+                done.Wait();
+            }
+            if (error != null) error.Throw();
+        }
+
+        private static Thread uiThread;
 
         /// <summary>The games' registry: a copy of stubs/registry, so the tracked files stay as they are.</summary>
         internal static void UseStubRegistry()
@@ -45,7 +75,7 @@ namespace LibraryTests
         internal static List<string> ClosingMessageBoxes(Action action)
         {
             List<string> captions = new List<string>();
-            Timer closer = new Timer { Interval = 100 };
+            System.Windows.Forms.Timer closer = new System.Windows.Forms.Timer { Interval = 100 };
             closer.Tick += (s, e) =>
             {
                 foreach (Form open in Application.OpenForms.Cast<Form>().ToList())

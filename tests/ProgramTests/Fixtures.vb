@@ -7,6 +7,41 @@ Imports s3pi.Interfaces
 Friend Module Fixtures
 
     Private m_RegistryReady As Boolean = False
+    Private ReadOnly m_UiWork As New System.Collections.Concurrent.BlockingCollection(Of Action)
+    Private m_UiThread As Threading.Thread
+
+    ''' <summary>
+    ''' Runs action on the one thread that makes every control of the tests: Mono's X11 driver
+    ''' must not be entered from two threads.
+    ''' </summary>
+    Friend Sub OnUiThread(ByVal action As Action)
+        SyncLock m_UiWork
+            If m_UiThread Is Nothing Then
+                m_UiThread = New Threading.Thread(Sub()
+                                                      For Each work As Action In m_UiWork.GetConsumingEnumerable()
+                                                          work()
+                                                      Next
+                                                  End Sub)
+                m_UiThread.IsBackground = True
+                m_UiThread.SetApartmentState(Threading.ApartmentState.STA)
+                m_UiThread.Start()
+            End If
+        End SyncLock
+        Dim failure As Runtime.ExceptionServices.ExceptionDispatchInfo = Nothing
+        Using done As New Threading.ManualResetEventSlim()
+            m_UiWork.Add(Sub()
+                             Try
+                                 action()
+                             Catch ex As Exception
+                                 failure = Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(ex)
+                             Finally
+                                 done.Set()
+                             End Try
+                         End Sub)
+            done.Wait()
+        End Using
+        If failure IsNot Nothing Then failure.Throw()
+    End Sub
 
     ''' <summary>The games' registry: a copy of stubs/registry, so the tracked files stay as they are.</summary>
     Friend Sub UseStubRegistry()
