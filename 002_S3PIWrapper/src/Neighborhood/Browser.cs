@@ -56,12 +56,15 @@ namespace S3PIWrapper.Neighborhood
         public Stream GetNeighborHood_Thumbnail()
         {
             Public_Shared_Data.ResourceEntryType nt = new Public_Shared_Data.ResourceEntryType();
+            nt.ResourceIndex = ushort.MaxValue;
             nt.ResourceType = 0x0668F635;
             nt.ResourceGroup = 0x00000000;
             nt.ResourceInstance = 0x0000000000000001;
             nt.ResourceCompressed = 0x0000;
             nt.ResourceUnknown2 = 0x00000001;
             Internal_Shared_Data.FindResource(ref nt);
+            // FindResource leaves the index at ushort.MaxValue when nothing matches.
+            if (nt.ResourceIndex == ushort.MaxValue) { return null; }
             System.IO.Stream retVal = Internal_Shared_Data.ExtractResource(ref nt, true);
             return retVal;
         }
@@ -80,6 +83,7 @@ namespace S3PIWrapper.Neighborhood
             nt.ResourceCompressed = 0xFFFF;
             nt.ResourceUnknown2 = 0x00000001;
             Internal_Shared_Data.FindResource(ref nt);
+            if (nt.ResourceIndex == ushort.MaxValue) { return null; }
             Stream retval = Internal_Shared_Data.ExtractResource(ref nt, true);
             if (retval == null) { return null; }
             else

@@ -187,7 +187,7 @@ namespace S3PIWrapper.Resource
             IResourceIndexEntry ee = pkg.Find(new string[] { "ResourceType" }, new TypedValue[] { new TypedValue(typeof(uint), (uint)0x0166038C) });
             if (ee == null)
             {
-                AResource.TGIBlock block = new AResource.TGIBlock(0, null, ResourceEntryIndex.ResourceType, ResourceEntryIndex.ResourceGroup, ResourceEntryIndex.ResourceInstance);
+                AResource.TGIBlock block = new AResource.TGIBlock(0, null, (uint)0x0166038C, (uint)0x0, 0);
                 ee = Internal_Shared_Data.CurrentPackage.AddResource(block, null, false);
             }
             if (ee == null) return;
@@ -392,7 +392,7 @@ namespace S3PIWrapper.DataTypes
                     { ResourceTypeInfo = s3pi.Extensions.ExtList.Ext["0x" + Convert.ToUInt32(Type).ToString("X8")]; }
                     else
                     { ResourceTypeInfo = s3pi.Extensions.ExtList.Ext["*"]; }
-                    if (ResourceTypeInfo.Count > 0) return ResourceTypeInfo[1];
+                    if (ResourceTypeInfo.Count > 1) return ResourceTypeInfo[1];
                     else return "";
                 }
                 catch (FileNotFoundException)
@@ -606,7 +606,7 @@ namespace S3PIWrapper.ObjectCloner
             IResourceIndexEntry ee = pkg.Find(new string[] { "ResourceType" }, new TypedValue[] { new TypedValue(typeof(uint), (uint)0x0166038C) });
             if (ee == null)
             {
-                AResource.TGIBlock block = new AResource.TGIBlock(0, null, LocalResourceViewer.ResType, LocalResourceViewer.ResGroup, LocalResourceViewer.ResInstance);
+                AResource.TGIBlock block = new AResource.TGIBlock(0, null, (uint)0x0166038C, (uint)0x0, 0);
                 ee = CurrentPackage.AddResource(block, null, false);
             }
             if (ee == null) return;
