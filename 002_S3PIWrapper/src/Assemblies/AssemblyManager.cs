@@ -44,6 +44,8 @@ namespace S3PIWrapper.Assemblies
 
                     ScriptResource.ScriptResource rr = new ScriptResource.ScriptResource(0, null);
                     rr.Assembly = new BinaryReader(AssemblyStream);
+                    ScriptInfo.ScriptResource = rr;
+                    ScriptInfo.AssemblyInfo = new AssemblyInfo(rr.Assembly.ReadBytes(Int32.Parse(rr.Assembly.BaseStream.Length.ToString())));
 
                     CurrentPackage.AddResource(AssemblyTGIBlock, rr.Stream, true);
                     UpdateNameMap(new S3PIWrapper.DataTypes.nmapTGI(ScriptInfo.TGI.Instance), ResourceName);

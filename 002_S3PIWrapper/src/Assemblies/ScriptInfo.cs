@@ -99,8 +99,7 @@ namespace S3PIWrapper.Assemblies
                 invokArgs[0] = this;
                 invokArgs[1] = AssemblyToImport;
                 invokArgs[2] = ResourceName;
-                System.Convert.ToBoolean(ImporterCallBack.Invoke(invokArgs));
-                IsImported = true;
+                IsImported = System.Convert.ToBoolean(ImporterCallBack.Invoke(invokArgs));
             }
             else
             {
