@@ -38,13 +38,14 @@ namespace LibraryTests
             ExceptionDispatchInfo error = null;
             using (ManualResetEventSlim done = new ManualResetEventSlim())
             {
-                uiWork.Add(() => { try { action(); } catch (Exception e) { error = ExceptionDispatchInfo.Capture(e); } finally { done.Set(); } });
+                uiWork.Add(() => { try { ClosingMessageBoxes(action, 2000); } catch (Exception e) { error = ExceptionDispatchInfo.Capture(e); } finally { done.Set(); } });
                 done.Wait();
             }
             if (error != null) error.Throw();
         }
 
         private static Thread uiThread;
+        private static int closerDepth;
 
         /// <summary>The games' registry: a copy of stubs/registry, so the tracked files stay as they are.</summary>
         internal static void UseStubRegistry()
@@ -71,19 +72,24 @@ namespace LibraryTests
             return folder;
         }
 
-        /// <summary>Runs action, closing each message box it shows; returns their captions.</summary>
-        internal static List<string> ClosingMessageBoxes(Action action)
+        /// <summary>
+        /// Runs action, closing each message box it shows; returns their captions. Every test on
+        /// the UI thread runs under a slower one, so a box no test expects cannot hang the run.
+        /// </summary>
+        internal static List<string> ClosingMessageBoxes(Action action, int interval = 100)
         {
             List<string> captions = new List<string>();
-            System.Windows.Forms.Timer closer = new System.Windows.Forms.Timer { Interval = 100 };
+            int depth = ++closerDepth;
+            System.Windows.Forms.Timer closer = new System.Windows.Forms.Timer { Interval = interval };
             closer.Tick += (s, e) =>
             {
+                if (depth != closerDepth) return;
                 foreach (Form open in Application.OpenForms.Cast<Form>().ToList())
                     if (open.GetType().Name == "MessageBoxForm") { captions.Add(open.Text); open.Close(); }
             };
             closer.Start();
             try { action(); }
-            finally { closer.Stop(); }
+            finally { closer.Stop(); closerDepth--; }
             return captions;
         }
     }

@@ -9,6 +9,7 @@ Friend Module Fixtures
     Private m_RegistryReady As Boolean = False
     Private ReadOnly m_UiWork As New System.Collections.Concurrent.BlockingCollection(Of Action)
     Private m_UiThread As Threading.Thread
+    Private m_CloserDepth As Integer = 0
 
     ''' <summary>
     ''' Runs action on the one thread that makes every control of the tests: Mono's X11 driver
@@ -31,7 +32,7 @@ Friend Module Fixtures
         Using done As New Threading.ManualResetEventSlim()
             m_UiWork.Add(Sub()
                              Try
-                                 action()
+                                 ClosingMessageBoxes(action, 2000)
                              Catch ex As Exception
                                  failure = Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(ex)
                              Finally
@@ -87,12 +88,18 @@ Friend Module Fixtures
         Return flags
     End Function
 
-    ''' <summary>Runs action, closing each message box it shows; returns their captions.</summary>
-    Friend Function ClosingMessageBoxes(ByVal action As Action) As List(Of String)
+    ''' <summary>
+    ''' Runs action, closing each message box it shows; returns their captions. Every test on the
+    ''' UI thread runs under a slower one, so a box no test expects cannot hang the run.
+    ''' </summary>
+    Friend Function ClosingMessageBoxes(ByVal action As Action, Optional ByVal interval As Integer = 100) As List(Of String)
         Dim captions As New List(Of String)
+        m_CloserDepth += 1
+        Dim depth As Integer = m_CloserDepth
         Dim closer As New Timer()
-        closer.Interval = 100
+        closer.Interval = interval
         AddHandler closer.Tick, Sub()
+                                    If depth <> m_CloserDepth Then Return
                                     For Each open As Form In Application.OpenForms.Cast(Of Form)().ToList()
                                         If open.GetType().Name = "MessageBoxForm" Then
                                             captions.Add(open.Text)
@@ -105,6 +112,7 @@ Friend Module Fixtures
             action()
         Finally
             closer.Stop()
+            m_CloserDepth -= 1
         End Try
         Return captions
     End Function
