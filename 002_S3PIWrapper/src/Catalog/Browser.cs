@@ -247,7 +247,7 @@ namespace S3PIWrapper.Catalog
               else
               {
                 MyCatalogObjectData.ObjectData.CatalogFunctionCategoryFlags = SortFlags.ConvertCategoryFlagsToString((uint)objectCatalog.FunctionCategoryFlags);
-                MyCatalogObjectData.ObjectData.CatalogCategorySubFlags = SortFlags.ConvertCategorySubFlagsToString((uint)objectCatalog.FunctionSubCategoryFlags);
+                MyCatalogObjectData.ObjectData.CatalogCategorySubFlags = SortFlags.ConvertCategorySubFlagsToString((ulong)objectCatalog.FunctionSubCategoryFlags);
               }
 
               break;
@@ -323,7 +323,7 @@ namespace S3PIWrapper.Catalog
               else
               {
                 returnFlags.FunctionSortFlags = (uint)objectCatalog.FunctionCategoryFlags;
-                returnFlags.FunctionSubSortFlags = (uint)objectCatalog.FunctionSubCategoryFlags;
+                returnFlags.FunctionSubSortFlags = (ulong)objectCatalog.FunctionSubCategoryFlags;
               }
               break;
             }
@@ -556,7 +556,7 @@ namespace S3PIWrapper.Catalog
         string MyResourceName = "";
 
         // Go thru all elements in the array
-        for (i = 0; i < CacheSystem.DataCache.Count - 1; i++)
+        for (i = 0; i < CacheSystem.DataCache.Count; i++)
         {
           Package_Names.Add(CacheSystem.DataCache[i].Cached_FilePath.ToLower() + @"\" + CacheSystem.DataCache[i].Cached_FileName.ToLower());
         }
