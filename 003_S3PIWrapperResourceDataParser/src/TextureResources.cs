@@ -180,14 +180,14 @@ namespace S3PIWrapper.ResourceDataParser
 
 
                 string _Compare = Public_Shared_Data.GamePath + @"\GameData\Shared\Packages\" + _PackageFile;
-                // If the package is not in the cache, both indices are -1, the loop does not run,
-                // and the method returns null.
+                // If the package is not in the cache, both indices are -1, the lookup of entry -1
+                // fails, and the method returns null.
                 StartColindex = _CacheFiles.IndexOf(_Compare.ToLower());
 
                 LastColindex = _CacheFiles.LastIndexOf(_Compare.ToLower());
 
 
-                for (i = StartColindex; i < LastColindex; i++)
+                for (i = StartColindex; i <= LastColindex; i++)
                 {
                     // An entry matches only when all three TGI parts and both flag values agree
                     // exactly.

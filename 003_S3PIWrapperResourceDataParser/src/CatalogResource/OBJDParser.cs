@@ -308,7 +308,7 @@ namespace CatalogResource
         {
             get
             {
-                ulong r = ((uint)(base.RoomSubCategoryFlags));
+                ulong r = ((ulong)(base.RoomSubCategoryFlags));
                 return r;
             }
             set
@@ -336,7 +336,7 @@ namespace CatalogResource
         {
             get
             {
-                ulong r = (uint)base.FunctionSubCategoryFlags;
+                ulong r = (ulong)base.FunctionSubCategoryFlags;
                 return r;
             }
             set

@@ -27,15 +27,15 @@ namespace S3PIWrapper.ResourceDataParser.Parser
             _colorData.Add(0x00, "Recipe : Layer 00 : Color 00 : Change Flag");
 
             customResourceType = typeof(CustomDataTypes);
-            foreach (var field in customResourceType.GetFields())
+            foreach (var field in customResourceType.GetProperties())
             {
                 int val = (int)field.GetValue(customResourceType);
 
                 if (val == 0x01)
                 {
-                    _colorData.Add(0x01, field.Name + " : HSB : C#1");
-                    _colorData.Add(0x02, field.Name + " : HSB : C#2");
-                    _colorData.Add(0x03, field.Name + " : HSB : C#3");
+                    _colorData[0x01] = field.Name + " : HSB : C#1";
+                    _colorData[0x02] = field.Name + " : HSB : C#2";
+                    _colorData[0x03] = field.Name + " : HSB : C#3";
                 }
                 else if (val == 0x04)
                 {
@@ -43,10 +43,10 @@ namespace S3PIWrapper.ResourceDataParser.Parser
                     // pattern slot.
                     for (int i = 0x1, j = 0x1; i < 0xC; i += 0x4, ++j)
                     {
-                        _colorData.Add(i + 0x00, field.Name + " : Level " + j + " : C#1");
-                        _colorData.Add(i + 0x01, field.Name + " : Level " + j + " : C#2");
-                        _colorData.Add(i + 0x02, field.Name + " : Level " + j + " : C#3");
-                        _colorData.Add(i + 0x03, field.Name + " : Level " + j + " : Pattern");
+                        _colorData[i + 0x00] = field.Name + " : Level " + j + " : C#1";
+                        _colorData[i + 0x01] = field.Name + " : Level " + j + " : C#2";
+                        _colorData[i + 0x02] = field.Name + " : Level " + j + " : C#3";
+                        _colorData[i + 0x03] = field.Name + " : Level " + j + " : Pattern";
                     }
                 }
             }
@@ -57,44 +57,45 @@ namespace S3PIWrapper.ResourceDataParser.Parser
 
             _flatData.Add(0x0000, "Flat : Change Flag");
 
-            // i takes only the values 1 and 38, which gives two label blocks of 37 keys each.
-            for (int i = 0x1, j = 0x1; i < 0x26; i += 0x25, ++j)
+            // i takes only the values 1 and 38, which gives two label blocks keyed as the reader
+            // below reads them.
+            for (int i = 0x1, j = 0x1; i <= 0x26; i += 0x25, ++j)
             {
-                foreach (var field in customResourceType.GetFields())
+                foreach (var field in customResourceType.GetProperties())
                 {
                     int val = (int)field.GetValue(customResourceType);
 
                     if (val == 0x01)
                     {
-                        _flatData.Add(0x01 + i, field.Name + " : HSB : C#1");
-                        _flatData.Add(0x02 + i, field.Name + " : HSB : C#2");
-                        _flatData.Add(0x03 + i, field.Name + " : HSB : C#3");
+                        _flatData[0x01 + i] = field.Name + " : HSB : C#1";
+                        _flatData[0x02 + i] = field.Name + " : HSB : C#2";
+                        _flatData[0x03 + i] = field.Name + " : HSB : C#3";
                     }
                     else if (val == 0x04)
                     {
-                        for (int x = 0x4, k = 0x1; x < 0x1B; x += 0x4, ++k)
+                        for (int x = 0x0, k = 0x1; x < 0x1B; x += 0x4, ++k)
                         {
-                            _flatData.Add(x + i + 0x00, field.Name + " : Level " + k + " : C#1");
-                            _flatData.Add(x + i + 0x01, field.Name + " : Level " + k + " : C#2");
-                            _flatData.Add(x + i + 0x02, field.Name + " : Level " + k + " : C#3");
-                            _flatData.Add(x + i + 0x03, field.Name + " : Level " + k + " : Pattern");
+                            _flatData[x + i + 0x00] = field.Name + " : Level " + k + " : C#1";
+                            _flatData[x + i + 0x01] = field.Name + " : Level " + k + " : C#2";
+                            _flatData[x + i + 0x02] = field.Name + " : Level " + k + " : C#3";
+                            _flatData[x + i + 0x03] = field.Name + " : Level " + k + " : Pattern";
                         }
                     }
 
                     if (val == 0x01)
                     {
-                        _flatData.Add(0x1c + i, field.Name + " : HSB : C#1");
-                        _flatData.Add(0x1d + i, field.Name + " : HSB : C#2");
-                        _flatData.Add(0x1e + i, field.Name + " : HSB : C#3");
+                        _flatData[0x1c + i] = field.Name + " : HSB : C#1";
+                        _flatData[0x1d + i] = field.Name + " : HSB : C#2";
+                        _flatData[0x1e + i] = field.Name + " : HSB : C#3";
                     }
                     else if (val == 0x04)
                     {
                         for (int x = 0x1f, k = 0x1; x < 0x26; x += 0x04, ++k)
                         {
-                            _flatData.Add(x + i + 0x00, field.Name + " : Level " + k + " : C#1");
-                            _flatData.Add(x + i + 0x01, field.Name + " : Level " + k + " : C#2");
-                            _flatData.Add(x + i + 0x02, field.Name + " : Level " + k + " : C#3");
-                            _flatData.Add(x + i + 0x03, field.Name + " : Level " + k + " : Pattern");
+                            _flatData[x + i + 0x00] = field.Name + " : Level " + k + " : C#1";
+                            _flatData[x + i + 0x01] = field.Name + " : Level " + k + " : C#2";
+                            _flatData[x + i + 0x02] = field.Name + " : Level " + k + " : C#3";
+                            _flatData[x + i + 0x03] = field.Name + " : Level " + k + " : Pattern";
                         }
                     }
                 }
@@ -152,7 +153,7 @@ namespace S3PIWrapper.ResourceDataParser.Parser
             _flatData[0x00] += "|" + reader.ReadUInt16();
 
             //:[The foal or baby's BGCs] {HSBP}
-            for (int i = 0x01, j = 0; i < 0x26; i += 0x25, ++j)
+            for (int i = 0x01, j = 0; i <= 0x26; i += 0x25, ++j)
             {
                 for (int k = i, l = 0x00; k < (0x1b + i); k += 0x04, ++l)
                 {

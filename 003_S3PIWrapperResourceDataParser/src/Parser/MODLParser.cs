@@ -75,7 +75,7 @@ namespace S3PIWrapper.ResourceDataParser.Parser
             int i = 0;
 
 
-            for (i = 0; i < _SceneGraph.InternalChunks.Count; i++)
+            for (i = 0; _SceneGraph.InternalChunks != null && i < _SceneGraph.InternalChunks.Count; i++)
             {
                 String Temp = "";
                 // Type and group are printed as 8 hex digits, and the instance as 16.
@@ -89,7 +89,7 @@ namespace S3PIWrapper.ResourceDataParser.Parser
             }
 
 
-            for (i = 0; i < _SceneGraph.ExternalResources.Count; i++)
+            for (i = 0; _SceneGraph.ExternalResources != null && i < _SceneGraph.ExternalResources.Count; i++)
             {
                 String Temp = "";
                 Temp = Temp + "External Resource: " + "StreamOffset: 0x" + _SceneGraph.ExternalResources[i].Offset.ToString("X8") + "\n";

@@ -61,7 +61,7 @@ namespace S3PIWrapper.ResourceDataParser.Parser
             int DEBUG_INT_INDEX = 0;
 
             //debug
-            for (DEBUG_INT_INDEX = 0; DEBUG_INT_INDEX < _SceneGraph.InternalChunks.Count; DEBUG_INT_INDEX++)
+            for (DEBUG_INT_INDEX = 0; _SceneGraph.InternalChunks != null && DEBUG_INT_INDEX < _SceneGraph.InternalChunks.Count; DEBUG_INT_INDEX++)
             {
                 string Console_Extra = "";
                 Console_Extra = Console_Extra + "Internal Chunk: Offset: 0x" + _SceneGraph.InternalChunks[DEBUG_INT_INDEX].ChunkOffset.ToString("X8") + "\n";
@@ -72,10 +72,10 @@ namespace S3PIWrapper.ResourceDataParser.Parser
                 Console_Extra = Console_Extra + " Instance: 0x" + _SceneGraph.InternalChunks[DEBUG_INT_INDEX].I64.ToString("X16");
             }
 
-            int ITG_NUM = _SceneGraph.InternalChunks.Count;
+            int ITG_NUM = _SceneGraph.InternalChunks == null ? 0 : _SceneGraph.InternalChunks.Count;
 
             //debug
-            for (DEBUG_INT_INDEX = 0; DEBUG_INT_INDEX < _SceneGraph.ExternalResources.Count; DEBUG_INT_INDEX++)
+            for (DEBUG_INT_INDEX = 0; _SceneGraph.ExternalResources != null && DEBUG_INT_INDEX < _SceneGraph.ExternalResources.Count; DEBUG_INT_INDEX++)
             {
                 string Console_Extra = "";
                 Console_Extra = Console_Extra + "External Resource: StreamOffset: 0x" + _SceneGraph.ExternalResources[DEBUG_INT_INDEX].Offset.ToString("X8") + "\n";
@@ -84,7 +84,7 @@ namespace S3PIWrapper.ResourceDataParser.Parser
                 Console_Extra = Console_Extra + " Intance: 0x" + _SceneGraph.ExternalResources[DEBUG_INT_INDEX].I64.ToString("X16");
             }
 
-            int ITX_NUM = _SceneGraph.InternalChunks.Count;
+            int ITX_NUM = _SceneGraph.InternalChunks == null ? 0 : _SceneGraph.InternalChunks.Count;
         }
     }
 }
