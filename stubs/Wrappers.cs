@@ -20,6 +20,34 @@ namespace s3pi.DefaultResource
         public DefaultResourceHandler() { }
     }
 
+    /// <summary>
+    /// A resource that is a map from instance to text; Add throws on a duplicate key, the indexer
+    /// overwrites, and every edit shows in Stream.
+    /// </summary>
+    public abstract class StringMapResource : AResource, IDictionary<ulong, string>
+    {
+        protected readonly Dictionary<ulong, string> map = new Dictionary<ulong, string>();
+
+        protected StringMapResource(int APIversion) : base(APIversion, null) { }
+
+        public string this[ulong key] { get { return map[key]; } set { map[key] = value; dirty = true; } }
+        public ICollection<ulong> Keys { get { return map.Keys; } }
+        public ICollection<string> Values { get { return map.Values; } }
+        public int Count { get { return map.Count; } }
+        public bool IsReadOnly { get { return false; } }
+        public void Add(ulong key, string value) { map.Add(key, value); dirty = true; }
+        public void Add(KeyValuePair<ulong, string> item) { Add(item.Key, item.Value); }
+        public void Clear() { map.Clear(); dirty = true; }
+        public bool Contains(KeyValuePair<ulong, string> item) { return ((ICollection<KeyValuePair<ulong, string>>)map).Contains(item); }
+        public bool ContainsKey(ulong key) { return map.ContainsKey(key); }
+        public void CopyTo(KeyValuePair<ulong, string>[] array, int arrayIndex) { ((ICollection<KeyValuePair<ulong, string>>)map).CopyTo(array, arrayIndex); }
+        public IEnumerator<KeyValuePair<ulong, string>> GetEnumerator() { return map.GetEnumerator(); }
+        IEnumerator IEnumerable.GetEnumerator() { return map.GetEnumerator(); }
+        public bool Remove(ulong key) { dirty = true; return map.Remove(key); }
+        public bool Remove(KeyValuePair<ulong, string> item) { dirty = true; return ((ICollection<KeyValuePair<ulong, string>>)map).Remove(item); }
+        public bool TryGetValue(ulong key, out string value) { return map.TryGetValue(key, out value); }
+    }
+
     /// <summary>The raw payload of any resource.</summary>
     public class DefaultResource : AResource
     {
@@ -106,11 +134,9 @@ namespace s3pi.Extensions
 namespace NameMapResource
 {
     /// <summary>Instance to name map; edits show in Stream.</summary>
-    public class NameMapResource : AResource, IDictionary<ulong, string>
+    public class NameMapResource : s3pi.DefaultResource.StringMapResource
     {
-        private readonly Dictionary<ulong, string> map = new Dictionary<ulong, string>();
-
-        public NameMapResource(int APIversion, Stream s) : base(APIversion, null)
+        public NameMapResource(int APIversion, Stream s) : base(APIversion)
         {
             byte[] data = ReadAll(s);
             if (data.Length == 0) return;
@@ -137,34 +163,15 @@ namespace NameMapResource
             w.Flush();
             return ms;
         }
-
-        public string this[ulong key] { get { return map[key]; } set { map[key] = value; dirty = true; } }
-        public ICollection<ulong> Keys { get { return map.Keys; } }
-        public ICollection<string> Values { get { return map.Values; } }
-        public int Count { get { return map.Count; } }
-        public bool IsReadOnly { get { return false; } }
-        public void Add(ulong key, string value) { map.Add(key, value); dirty = true; }
-        public void Add(KeyValuePair<ulong, string> item) { Add(item.Key, item.Value); }
-        public void Clear() { map.Clear(); dirty = true; }
-        public bool Contains(KeyValuePair<ulong, string> item) { return ((ICollection<KeyValuePair<ulong, string>>)map).Contains(item); }
-        public bool ContainsKey(ulong key) { return map.ContainsKey(key); }
-        public void CopyTo(KeyValuePair<ulong, string>[] array, int arrayIndex) { ((ICollection<KeyValuePair<ulong, string>>)map).CopyTo(array, arrayIndex); }
-        public IEnumerator<KeyValuePair<ulong, string>> GetEnumerator() { return map.GetEnumerator(); }
-        IEnumerator IEnumerable.GetEnumerator() { return map.GetEnumerator(); }
-        public bool Remove(ulong key) { dirty = true; return map.Remove(key); }
-        public bool Remove(KeyValuePair<ulong, string> item) { dirty = true; return ((ICollection<KeyValuePair<ulong, string>>)map).Remove(item); }
-        public bool TryGetValue(ulong key, out string value) { return map.TryGetValue(key, out value); }
     }
 }
 
 namespace StblResource
 {
-    /// <summary>String table; Add throws on a duplicate key, the indexer overwrites.</summary>
-    public class StblResource : AResource, IDictionary<ulong, string>
+    /// <summary>String table.</summary>
+    public class StblResource : s3pi.DefaultResource.StringMapResource
     {
-        private readonly Dictionary<ulong, string> map = new Dictionary<ulong, string>();
-
-        public StblResource(int APIversion, Stream s) : base(APIversion, null)
+        public StblResource(int APIversion, Stream s) : base(APIversion)
         {
             byte[] data = ReadAll(s);
             if (data.Length == 0) return;
@@ -194,23 +201,6 @@ namespace StblResource
             w.Flush();
             return ms;
         }
-
-        public string this[ulong key] { get { return map[key]; } set { map[key] = value; dirty = true; } }
-        public ICollection<ulong> Keys { get { return map.Keys; } }
-        public ICollection<string> Values { get { return map.Values; } }
-        public int Count { get { return map.Count; } }
-        public bool IsReadOnly { get { return false; } }
-        public void Add(ulong key, string value) { map.Add(key, value); dirty = true; }
-        public void Add(KeyValuePair<ulong, string> item) { Add(item.Key, item.Value); }
-        public void Clear() { map.Clear(); dirty = true; }
-        public bool Contains(KeyValuePair<ulong, string> item) { return ((ICollection<KeyValuePair<ulong, string>>)map).Contains(item); }
-        public bool ContainsKey(ulong key) { return map.ContainsKey(key); }
-        public void CopyTo(KeyValuePair<ulong, string>[] array, int arrayIndex) { ((ICollection<KeyValuePair<ulong, string>>)map).CopyTo(array, arrayIndex); }
-        public IEnumerator<KeyValuePair<ulong, string>> GetEnumerator() { return map.GetEnumerator(); }
-        IEnumerator IEnumerable.GetEnumerator() { return map.GetEnumerator(); }
-        public bool Remove(ulong key) { dirty = true; return map.Remove(key); }
-        public bool Remove(KeyValuePair<ulong, string> item) { dirty = true; return ((ICollection<KeyValuePair<ulong, string>>)map).Remove(item); }
-        public bool TryGetValue(ulong key, out string value) { return map.TryGetValue(key, out value); }
     }
 }
 

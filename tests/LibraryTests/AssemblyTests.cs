@@ -1,10 +1,8 @@
 using System.IO;
 using System.Linq;
 using S3PIWrapper.Assemblies;
-using S3PIWrapper.Resource;
 using Xunit;
 using static LibraryTests.PackageFixtures;
-using Shared = S3PIWrapper.Public_Shared_Data;
 
 namespace LibraryTests
 {
@@ -20,15 +18,6 @@ namespace LibraryTests
             ScriptResource.ScriptResource script = new ScriptResource.ScriptResource(0, null);
             using (FileStream file = File.OpenRead(dll)) script.Assembly = new BinaryReader(file);
             return script.AsBytes;
-        }
-
-        private static string NameOf(string file, ulong instance)
-        {
-            Searcher searcher = new Searcher(file);
-            Shared.ResourceEntryType named = new Shared.ResourceEntryType { ResourceInstance = instance };
-            searcher.GetResourceName(ref named);
-            searcher.Dispose();
-            return named.ResourceName;
         }
 
         [Fact]

@@ -23,6 +23,16 @@ namespace LibraryTests
             return file;
         }
 
+        /// <summary>The name a package's name map gives an instance, read through Searcher.</summary>
+        internal static string NameOf(string file, ulong instance)
+        {
+            S3PIWrapper.Resource.Searcher searcher = new S3PIWrapper.Resource.Searcher(file);
+            S3PIWrapper.Public_Shared_Data.ResourceEntryType named = new S3PIWrapper.Public_Shared_Data.ResourceEntryType { ResourceInstance = instance };
+            searcher.GetResourceName(ref named);
+            searcher.Dispose();
+            return named.ResourceName;
+        }
+
         /// <summary>Every entry of a package on disk as (type, group, instance) to its bytes.</summary>
         internal static Dictionary<(uint, uint, ulong), byte[]> Read(string file)
         {

@@ -38,11 +38,7 @@ namespace LibraryTests
             Assert.Equal(new byte[] { 7 }, Read(file)[(OBJD, 0, 0x33)]);
             Assert.Contains((NameMap, 0u, 0ul), Read(file).Keys);
             Assert.Equal(4, Read(file).Count);
-            searcher = new Searcher(file);
-            Shared.ResourceEntryType named = new Shared.ResourceEntryType { ResourceInstance = 0x11 };
-            searcher.GetResourceName(ref named);
-            searcher.Dispose();
-            Assert.Equal("MyObject", named.ResourceName);
+            Assert.Equal("MyObject", NameOf(file, 0x11));
         }
 
         [Fact]
@@ -56,12 +52,12 @@ namespace LibraryTests
                 Assert.True(viewer.ResourceAdded);
             }
             Assert.Equal(new byte[] { 5, 6 }, Read(file)[(OBJD, 0, 0x44)]);
-            Searcher searcher = new Searcher(file);
-            Shared.ResourceEntryType named = new Shared.ResourceEntryType { ResourceInstance = 0x44 };
-            searcher.GetResourceName(ref named);
-            searcher.Dispose();
-            Assert.Equal("Clone", named.ResourceName);
+            Assert.Equal("Clone", NameOf(file, 0x44));
             Assert.Equal(2, Read(file).Count);
+
+            S3PIWrapper.Catalog.Browser.CatalogObjectData data = new S3PIWrapper.Catalog.Browser.CatalogObjectData();
+            new Cloner(file).GetCatalogDataFromStream(new MemoryStream(CatalogTests.CatalogBytes(1, 2, 9.5f, 0, 0, 0, 0)), ref data);
+            Assert.Equal(9.5f, data.ObjectData.CatalogPrice);
         }
 
         [Fact]
@@ -97,11 +93,7 @@ namespace LibraryTests
                 Assert.True(manager.WasXMLTuningImported);
             Assert.Equal(3, Read(existing).Count);
             Assert.StartsWith("<?xml", Encoding.UTF8.GetString(Read(existing)[(XmlTuning, 0, 0x55)]).TrimStart('\uFEFF'));
-            Searcher searcher = new Searcher(existing);
-            Shared.ResourceEntryType named = new Shared.ResourceEntryType { ResourceInstance = 0x55 };
-            searcher.GetResourceName(ref named);
-            searcher.Dispose();
-            Assert.Equal("GlobalMod", named.ResourceName);
+            Assert.Equal("GlobalMod", NameOf(existing, 0x55));
         }
 
         [Fact]
