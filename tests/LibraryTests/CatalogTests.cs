@@ -102,13 +102,11 @@ namespace LibraryTests
         }
 
         [Fact]
-        public void The_last_cached_entry_names_its_resource()
+        public void The_last_cached_entry_names_its_resource_and_a_game_without_thumbnails_gives_none()
         {
             Fixtures.OnUiThread(() =>
             {
                 string folder = Fixtures.NewFolder();
-                Directory.CreateDirectory(Path.Combine(folder, "Thumbnails"));
-                Make(Path.Combine(folder, "Thumbnails", "AllThumbnails.package"), new Res(0x2653E3CA, 0, 2, new byte[] { 0xF2 }));
                 string file = Make(Path.Combine(folder, "solo.package"),
                     new Res(OBJD, 0, 1, CatalogBytes(0x1111, 0x2222, 1f, 0, 0, 0, 0)),
                     new Res(STBL, 0, 0xF16B00BA8342F, StringTable((0x2222, "Desc")), 0xFFFF));
@@ -118,7 +116,8 @@ namespace LibraryTests
                 Browser.CatalogObjectData solo = Read(browser, folder + "\\solo.package", 0, OBJD, 1);
                 browser.Dispose();
                 Browser.CloseThumbnailPackage();
-                Assert.Equal(("SoloRes", "SoloRes", "Desc", -1), (solo.ResName, solo.ObjectData.CatalogName, solo.ObjectData.CatalogDescription, solo.ObjectData.CatalogThumbnailIndex));
+                Assert.Equal(("SoloRes", "SoloRes", "Desc", 1f, -1), (solo.ResName, solo.ObjectData.CatalogName, solo.ObjectData.CatalogDescription, solo.ObjectData.CatalogPrice, solo.ObjectData.CatalogThumbnailIndex));
+                Assert.Null(solo.ObjectData.CatalogThumbnail);
             });
         }
 

@@ -35,6 +35,17 @@ namespace LibraryTests
         }
 
         [Fact]
+        public void A_game_found_by_name_reads_path_and_language_from_its_own_entry()
+        {
+            Fixtures.OnUiThread(() =>
+            {
+                GameDataType sims3 = new GameDataType(GameType.Sims3, new KeyType(ExpansionKeyType.Base, 0), "The Sims 3");
+                Assert.Equal(@"C:\Program Files (x86)\Electronic Arts\The Sims 3", sims3.GameMetrics.GamePath);
+                Assert.Equal("ENG_US", sims3.GameMetrics.GameLanguageName);
+            });
+        }
+
+        [Fact]
         public void Sims2_reads_the_uninstall_string_and_maps_its_language_index()
         {
             Fixtures.OnUiThread(() =>

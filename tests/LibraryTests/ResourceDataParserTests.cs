@@ -56,10 +56,10 @@ namespace LibraryTests
                 w.Write((byte)0);
                 Tgis(w, (0x01661233, 0, 5), (0x736884B1, 7, 6));
             });
-            int before = new OBJKParser().kComponentHashes.Count;
             OBJKParser parser = new OBJKParser(new MemoryStream(objk));
             Assert.Equal(7u, parser.Version);
-            Assert.Equal(new[] { "kModelComponent", "Unknown kComponentType" }, parser.kComponentHashes.Skip(before).Select(c => c.kComponentName));
+            Assert.Equal(new[] { "kModelComponent", "Unknown kComponentType" }, parser.kComponentHashes.Select(c => c.kComponentName));
+            Assert.Equal(2, new OBJKParser(new MemoryStream(objk)).kComponentHashes.Count);
             Assert.Equal(2, parser.TGIBlockCount());
             Assert.Equal((0x736884B1u, 7u, 6ul), (parser.TGIBlockList[1].TID, parser.TGIBlockList[1].GID, parser.TGIBlockList[1].I64));
             parser.UpdateTGIBlockAtIndex(1, "1", "2", "3");
@@ -131,6 +131,7 @@ namespace LibraryTests
             parser.RoomSubFlags = 0x0200000000000000;
             parser.Price = 50f;
             parser.CatalogName = "Chair";
+            parser.CatalogDesc = "A soft chair";
             parser.NameGUID = 0xABCDEF;
             Assert.Equal((0x0200000000000000ul, 50f, 0xABCDEFul), (parser.RoomSubFlags, parser.Price, parser.NameGUID));
             Assert.Equal(("CatalogObjects/Name:Chair", "Chair"), (parser.CatalogName, parser.ObjectID_Name));

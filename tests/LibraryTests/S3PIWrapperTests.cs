@@ -56,8 +56,12 @@ namespace LibraryTests
             Assert.Equal(2, Read(file).Count);
 
             S3PIWrapper.Catalog.Browser.CatalogObjectData data = new S3PIWrapper.Catalog.Browser.CatalogObjectData();
-            new Cloner(file).GetCatalogDataFromStream(new MemoryStream(CatalogTests.CatalogBytes(1, 2, 9.5f, 0, 0, 0, 0)), ref data);
+            Cloner reader = new Cloner(file);
+            reader.GetCatalogDataFromStream(new MemoryStream(CatalogTests.CatalogBytes(1, 2, 9.5f, 0, 0, 0, 0)), ref data);
             Assert.Equal(9.5f, data.ObjectData.CatalogPrice);
+            data.ObjectData.CatalogPrice = 12f;
+            byte[] updated = reader.UpdateCatalogDataFromStream(new MemoryStream(CatalogTests.CatalogBytes(1, 2, 9.5f, 0, 0, 0, 0)), ref data);
+            Assert.Equal(12f, new CatalogResource.ObjectCatalogResource(0, new MemoryStream(updated)).CommonBlock.Price);
         }
 
         [Fact]
@@ -101,7 +105,7 @@ namespace LibraryTests
         {
             Assert.Equal("{OBJD-0x319E4F1D-0x00000000-0x0000000000000001}", new GenericTGI(OBJD, 0, 1).ToString());
             Assert.Equal(".nmap", new nmapTGI(7).TypeExt);
-            Assert.Equal("{UNKN-0x0333406C-0x00000002-0x0000000000000003}", new XMLTuningTGI(2, 3).ToString());
+            Assert.Equal("{_XML-0x0333406C-0x00000002-0x0000000000000003}", new XMLTuningTGI(2, 3).ToString());
         }
 
         [Fact]

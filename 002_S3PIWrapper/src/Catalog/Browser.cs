@@ -471,7 +471,7 @@ namespace S3PIWrapper.Catalog
       int i = 0;
 
       // Go thru all elements in the array
-      for (i = 0; i < ThumbnailresourceList.Count; i++)
+      for (i = 0; ThumbnailresourceList != null && i < ThumbnailresourceList.Count; i++)
       {
         Application.DoEvents();
         IResourceIndexEntry rie = ThumbnailresourceList[i];

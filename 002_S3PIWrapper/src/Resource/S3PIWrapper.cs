@@ -638,7 +638,10 @@ namespace S3PIWrapper.ObjectCloner
         }
         public Byte[] UpdateCatalogDataFromStream(Stream DataStream, ref S3PIWrapper.Catalog.Browser.CatalogObjectData MyCatalogObjectData)
         {
-            return null;
+            CatalogResource.ObjectCatalogResource CatalogResource = new CatalogResource.ObjectCatalogResource(0, DataStream);
+
+            CatalogResource.CommonBlock.Price = MyCatalogObjectData.ObjectData.CatalogPrice;
+            return CatalogResource.AsBytes;
         }
         #endregion
     }

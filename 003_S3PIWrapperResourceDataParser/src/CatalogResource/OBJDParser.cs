@@ -232,8 +232,6 @@ namespace CatalogResource
             set
             {
                 ((ObjectCatalogResource)(this)).CommonBlock.Desc = "CatalogObjects/Description:" + value;
-                // This setter overwrites _ObjectID_Name with the description text.
-                _ObjectID_Name = value;
                 this.UpdateStream(false);
             }
         }

@@ -172,11 +172,7 @@ namespace S3PIWrapper.ResourceDataParser.Parser
         //=================
         //PUBLIC FUNCTIONS
         //===================
-        private static List<_kComponentType> _kComponentHashes = new List<_kComponentType>();
-        /// <summary>
-        /// Backed by a static list that GetResourceData only appends to. It is shared by every
-        /// instance in the process.
-        /// </summary>
+        private List<_kComponentType> _kComponentHashes = new List<_kComponentType>();
         public IList<_kComponentType> kComponentHashes
         {
             get { return _kComponentHashes.AsReadOnly(); }

@@ -450,12 +450,10 @@ namespace S3PIWrapper.SimsGameData.DataTypes.HelperTypes.RegisteryQuerierHelper
                                 {
                                     //Found a Match GAME_UNINSTALL_PRODUCT_CODE holds the keyValue... DEBUG to Confirm Same Result
                                     ConsoleLogger.LogMessage(new StackTrace(true), "Found: " + GameName, false);
-                                    // RegistryKey.Name carries the full "HKEY_LOCAL_MACHINE\..."
-                                    // path, so removing the prefix leaves just the subkey name.
-                                    // Example: "...\Uninstall\{ABC}" becomes "{ABC}". The braces
+                                    // The subkey name is the "{ABC}" product code. The braces
                                     // are kept here because the later path lookups append this
                                     // value to the same prefix.
-                                    GAME_UNINSTALL_PRODUCT_CODE = tmpKey.Name.Replace(REGKEY_UNINSTALL_32BIT, "");
+                                    GAME_UNINSTALL_PRODUCT_CODE = subkey;
 
                                     // Now we strip off the '{' '}' characters...AND add it to our list...
                                     String tmp = GAME_UNINSTALL_PRODUCT_CODE.Replace("{","").Replace("}","");
@@ -535,9 +533,7 @@ namespace S3PIWrapper.SimsGameData.DataTypes.HelperTypes.RegisteryQuerierHelper
                                 {
                                     //Found a Match GAME_UNINSTALL_PRODUCT_CODE holds the keyValue... DEBUG to Confirm Same Result
                                     ConsoleLogger.LogMessage(new StackTrace(true), "Found: " + GameName, false);
-                                    // The tmpKey opened for the 64-bit path has the Wow6432Node
-                                    // prefix in its Name, so the 64-bit prefix is removed here.
-                                    GAME_UNINSTALL_PRODUCT_CODE = tmpKey.Name.Replace(REGKEY_UNINSTALL_64BIT, "");
+                                    GAME_UNINSTALL_PRODUCT_CODE = subkey;
 
                                     // Now we strip off the '{' '}' characters...AND add it to our list...
                                     String tmp = GAME_UNINSTALL_PRODUCT_CODE.Replace("{","").Replace("}","");
