@@ -302,10 +302,10 @@ Partial Public Class DebugConsoleControl
     End Sub
     Private Sub LogData(ByVal Message As String)
         DebugLogOuput.Items.Add(Message)
-        ' Every added row is scrolled into view whatever AutoScrollLogEntries is set to, once the
-        ' list has a window. A list that was never shown has none, and Mono would make one (from
-        ' whatever thread logs, the finalizer's too) only to fail scrolling it.
-        If DebugLogOuput.IsHandleCreated Then
+        ' An added row is scrolled into view when AutoScrollLogEntries is set, once the list has a
+        ' window. A list that was never shown has none, and Mono would make one (from whatever
+        ' thread logs, the finalizer's too) only to fail scrolling it.
+        If AutoScrollLogEntries AndAlso DebugLogOuput.IsHandleCreated Then
             DebugLogOuput.Items(DebugLogOuput.Items.Count - 1).EnsureVisible()
         End If
     End Sub

@@ -153,6 +153,7 @@ Public Class Form1
                     Radio.Font = grpEPSelector.Font
                     Dim g As Graphics = Radio.CreateGraphics()
                     Dim RadioSize As SizeF = g.MeasureString(Radio.Text, Radio.Font)
+                    g.Dispose()
                     ' The 25 pixels are added to the measured text width to leave room for the
                     ' radio or check glyph. A 140-pixel label gives a 165-pixel control.
                     Radio.Width = RadioSize.ToSize().Width + 25
@@ -174,6 +175,7 @@ Public Class Form1
                     check.Font = grpEPSelector.Font
                     Dim g As Graphics = check.CreateGraphics()
                     Dim CheckSize As SizeF = g.MeasureString(check.Text, check.Font)
+                    g.Dispose()
                     ' Check boxes start unchecked, so an expansion's code enters EPConversionCode
                     ' only when the user ticks it.
                     AddHandler check.CheckedChanged, AddressOf Me.EPSelector_RadioBtn_CheckChanged
