@@ -32,8 +32,9 @@ namespace S3PIWrapper
                     }
                 }
 
-                // The old package reference is dropped without being closed. Because of that,
-                // CurrentPackage is always null at the check below.
+                // The old package is closed before its reference is dropped, so CurrentPackage is
+                // always null at the check below.
+                if (CurrentPackage != null) s3pi.Package.Package.ClosePackage(0, CurrentPackage);
                 CurrentPackage = null;
 
                 if (CurrentPackage == null)
@@ -68,9 +69,10 @@ namespace S3PIWrapper
         {
             if (CurrentPackage != null)
             {
-                // If no package is open, the previous resourceList is kept, so it can be stale.
                 resourceList = CurrentPackage.GetResourceList;
             }
+            // If no package is open, no list is left over from an earlier one.
+            else resourceList = null;
 
             if (resourceList == null)
             {
@@ -126,8 +128,7 @@ namespace S3PIWrapper
 
             try
             {
-                // This overload always passes true and ignores AlwaysDefault.
-                res = s3pi.WrapperDealer.WrapperDealer.GetResource(0, CurrentPackage, rie, true);
+                res = s3pi.WrapperDealer.WrapperDealer.GetResource(0, CurrentPackage, rie, AlwaysDefault);
             }
             catch (Exception ex)
             {
@@ -171,9 +172,8 @@ namespace S3PIWrapper
         }
 
         /// <summary>
-        /// This matches on the name in place of the instance. nameMapTest must exist: if the
-        /// package has no name map and none was loaded earlier, the indexer throws a
-        /// NullReferenceException.
+        /// This matches on the name in place of the instance. A package without a name map
+        /// matches nothing.
         /// </summary>
         internal static void FindInstance(ref S3PIWrapper.Public_Shared_Data.ResourceEntryType ResourceEntryIndex)
         {
@@ -187,7 +187,7 @@ namespace S3PIWrapper
                     rie.ResourceGroup == ResourceEntryIndex.ResourceGroup &&
                     rie.Compressed == ResourceEntryIndex.ResourceCompressed &&
                     rie.Unknown2 == ResourceEntryIndex.ResourceUnknown2 &&
-                    nameMapTest.ContainsKey(rie.Instance) &&
+                    nameMapTest != null && nameMapTest.ContainsKey(rie.Instance) &&
                     ResourceEntryIndex.ResourceName == nameMapTest[rie.Instance])
                 {
                     ResourceEntryIndex.ResourceIndex = i;
@@ -203,12 +203,13 @@ namespace S3PIWrapper
             string[] fieldNames = new string[] { "ResourceType" };
             // Only the first entry of this resource type is read as the name map.
             s3pi.Interfaces.TypedValue[] fieldValues = new s3pi.Interfaces.TypedValue[] { new s3pi.Interfaces.TypedValue(typeof(uint), (uint)0x0166038C) };
-            s3pi.Interfaces.IResourceIndexEntry rie = pkg.Find(fieldNames, fieldValues);
+            // Names of an earlier package are not kept for one without a name map.
+            nameMapTest = null;
+            s3pi.Interfaces.IResourceIndexEntry rie = pkg == null ? null : pkg.Find(fieldNames, fieldValues);
             if (rie != null)
             {
                 s3pi.Interfaces.IResource res = ExtractResource(rie, true);
-                // A null res from ExtractResource throws here.
-                nameMapTest = new NameMapResource.NameMapResource(0, res.Stream);
+                if (res != null) nameMapTest = new NameMapResource.NameMapResource(0, res.Stream);
             }
         }
         #endregion

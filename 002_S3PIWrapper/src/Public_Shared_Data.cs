@@ -127,8 +127,7 @@ namespace S3PIWrapper
 
                 String timestamp;
 
-                // "hh" is the 12-hour clock with no AM/PM, so 01:00 and 13:00 give the same stamp.
-                timestamp = dt.ToString("yyyyMMddhhmmss");
+                timestamp = dt.ToString("yyyyMMddHHmmss");
 
                 return timestamp;
             }

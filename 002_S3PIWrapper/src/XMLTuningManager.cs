@@ -136,9 +136,10 @@ namespace S3PIWrapper
                         if (Filename != "" && Filename != null)
                         {
                             CurrentPackage.SaveAs(Filename + ".tmp");
-                            // The package is closed before the swap, so it cannot be used
-                            // afterwards.
+                            // The package is closed before the swap and let go, so Dispose does
+                            // not save it again.
                             Package.ClosePackage(0, CurrentPackage);
+                            CurrentPackage = null;
 
                             // The temporary file is moved into place only when the target exists;
                             // otherwise it stays under the ".tmp" name.
@@ -250,6 +251,7 @@ namespace S3PIWrapper
                 {
                     try { SavePackage(); }
                     catch (Exception ex) { Console.WriteLine(ex.Message + "\n\n" + ex.StackTrace); }
+                    if (CurrentPackage != null) Package.ClosePackage(0, CurrentPackage);
                 }
             }
         }

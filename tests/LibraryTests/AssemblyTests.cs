@@ -46,7 +46,13 @@ namespace LibraryTests
             {
                 again.AssemblyData[0].ScriptInfo.ExportAssembly(export);
                 Assert.False(again.AssemblyData[0].ScriptInfo.IsExported);
+                byte[] otherOfSameSize = new byte[new FileInfo(WrapperDll).Length];
+                File.ReadAllBytes(StubsDll).CopyTo(otherOfSameSize, 0);
+                File.WriteAllBytes(export + "S3PIWrapper.dll", otherOfSameSize);
+                again.AssemblyData[0].ScriptInfo.ExportAssembly(export);
+                Assert.True(again.AssemblyData[0].ScriptInfo.IsExported);
             }
+            Assert.Equal(File.ReadAllBytes(WrapperDll), File.ReadAllBytes(export + "S3PIWrapper.dll"));
             Assert.Throws<DirectoryNotFoundException>(() => wrapper.ExportAssembly(Path.Combine(folder, "missing") + Path.DirectorySeparatorChar));
         }
 

@@ -62,7 +62,7 @@ namespace LibraryTests
                     new Res(Fence, 0, 2, CatalogBytes(0x3333, 0x4444, 10f, 0, 0, 0, 0)),
                     new Res(Stairs, 0, 3, CatalogBytes(0x5555, 0x6666, 20f, 0, 0, 0, 0)),
                     new Res(Fireplace, 0, 4, CatalogBytes(0x7777, 0x8888, 30f, 0, 0, 0, 0)),
-                    new Res(STBL, 0, 0xF16B00BA8342F, StringTable((0x1111, "Bed"), (0x2222, "A soft bed"), (0x3333, "Fence"), (0x5555, "Stairs")), 0xFFFF));
+                    new Res(STBL, 0, 0xF16B00BA8342F, StringTable((0x1111, "Bed"), (0x2222, "A soft bed"), (0x3333, "Fence"), (0x5555, "Stairs"), (0x6666, "")), 0xFFFF));
                 Public_Shared_Data.GamePath = folder;
                 string package = folder + "\\catalog.package";
                 CacheSystem.DataCache = new List<CacheSystem._CacheType> { Cached(folder, "other.package", "Other") };
@@ -80,7 +80,7 @@ namespace LibraryTests
                     Assert.Equal((10f, "Fence", "none", "Fences", 0), (fence.ObjectData.CatalogPrice, fence.ObjectData.CatalogName, fence.ObjectData.CatalogDescription, fence.ObjectData.CatalogCategorySubFlags, fence.ObjectData.CatalogThumbnailIndex));
 
                     Browser.CatalogObjectData stairs = Read(browser, package, 2, Stairs, 3);
-                    Assert.Equal((20f, "Stairs", -1), (stairs.ObjectData.CatalogPrice, stairs.ObjectData.CatalogName, stairs.ObjectData.CatalogThumbnailIndex));
+                    Assert.Equal((20f, "Stairs", "", -1), (stairs.ObjectData.CatalogPrice, stairs.ObjectData.CatalogName, stairs.ObjectData.CatalogDescription, stairs.ObjectData.CatalogThumbnailIndex));
                     Assert.Null(stairs.ObjectData.CatalogThumbnail);
 
                     Browser.CatalogObjectData fire = Read(browser, package, 3, Fireplace, 4);
@@ -102,14 +102,14 @@ namespace LibraryTests
         }
 
         [Fact]
-        public void The_last_cached_entry_names_its_resource_and_a_game_without_thumbnails_gives_none()
+        public void The_last_cached_entry_names_its_empty_named_resource_and_a_game_without_thumbnails_gives_none()
         {
             Fixtures.OnUiThread(() =>
             {
                 string folder = Fixtures.NewFolder();
                 string file = Make(Path.Combine(folder, "solo.package"),
                     new Res(OBJD, 0, 1, CatalogBytes(0x1111, 0x2222, 1f, 0, 0, 0, 0)),
-                    new Res(STBL, 0, 0xF16B00BA8342F, StringTable((0x2222, "Desc")), 0xFFFF));
+                    new Res(STBL, 0, 0xF16B00BA8342F, StringTable((0x1111, ""), (0x2222, "Desc")), 0xFFFF));
                 Public_Shared_Data.GamePath = folder;
                 CacheSystem.DataCache = new List<CacheSystem._CacheType> { Cached(folder, "other.package", "Other"), Cached(folder, "solo.package", "SoloRes") };
                 Browser browser = new Browser(file);

@@ -16,7 +16,7 @@ namespace LibraryTests
         private const uint OBJD = 0x319E4F1D, NameMap = 0x0166038C, XmlTuning = 0x0333406C;
 
         [Fact]
-        public void Searcher_reads_entries_names_them_and_adds_or_replaces()
+        public void Searcher_reads_entries_names_them_finds_by_name_and_adds_or_replaces()
         {
             string file = Make(Path.Combine(Fixtures.NewFolder(), "a.package"),
                 new Res(OBJD, 0, 0x11, new byte[] { 1, 2, 3 }), new Res(0x00B2D882, 5, 0x22, new byte[] { 9 }));
@@ -28,6 +28,9 @@ namespace LibraryTests
             Assert.Equal(new byte[] { 1, 2, 3 }, entry.DataStream.ToArray());
             entry.ResourceName = "MyObject";
             searcher.SetResourceName(ref entry);
+            Shared.ResourceEntryType found = new Shared.ResourceEntryType { ResourceName = "myobj" };
+            Fixtures.OnUiThread(() => Assert.Equal(new[] { "" }, Fixtures.ClosingMessageBoxes(() => searcher.FindResInstance(ref found))));
+            Assert.Equal(("MyObject", 0, 0x11ul), (found.ResourceName, found.ResourceIndex, found.ResourceInstance));
             Shared.ResourceEntryType added = new Shared.ResourceEntryType { ResourceType = OBJD, ResourceInstance = 0x33, DataStream = new MemoryStream(new byte[] { 7 }) };
             Assert.True(searcher.AddResource(ref added));
             Shared.ResourceEntryType replaced = new Shared.ResourceEntryType { ResourceType = OBJD, ResourceInstance = 0x11, DataStream = new MemoryStream(new byte[] { 4, 4 }) };

@@ -46,6 +46,7 @@ namespace S3PIWrapper.Assemblies
                     rr.Assembly = new BinaryReader(AssemblyStream);
                     ScriptInfo.ScriptResource = rr;
                     ScriptInfo.AssemblyInfo = new AssemblyInfo(rr.Assembly.ReadBytes(Int32.Parse(rr.Assembly.BaseStream.Length.ToString())));
+                    AssemblyStream.Close();
 
                     CurrentPackage.AddResource(AssemblyTGIBlock, rr.Stream, true);
                     UpdateNameMap(new S3PIWrapper.DataTypes.nmapTGI(ScriptInfo.TGI.Instance), ResourceName);
@@ -77,6 +78,7 @@ namespace S3PIWrapper.Assemblies
                     rr.Assembly = new BinaryReader(AssemblyStream);
                     ScriptInfo.ScriptResource = rr;
                     ScriptInfo.AssemblyInfo = new AssemblyInfo(rr.Assembly.ReadBytes(Int32.Parse(rr.Assembly.BaseStream.Length.ToString())));
+                    AssemblyStream.Close();
 
                     if (!FindResource())
                     {
@@ -171,6 +173,7 @@ namespace S3PIWrapper.Assemblies
                                 {
                                     System.IO.File.Delete(Filename);
                                     System.IO.File.Move(Filename + ".tmp", Filename);
+                                    CurrentPackage = Package.OpenPackage(0, Filename, true);
                                 }
                                 return true;
                             }
@@ -321,6 +324,7 @@ namespace S3PIWrapper.Assemblies
                     {
                         Console.WriteLine(ex.Message + "\n\n" + ex.StackTrace);
                     }
+                    if (CurrentPackage != null) Package.ClosePackage(0, CurrentPackage);
                 }
             }
         }

@@ -122,8 +122,9 @@ namespace S3PIWrapper.Assemblies
                 {
                     FileStream fs = new FileStream(exportFilepath, FileMode.Open, FileAccess.Read);
                     BinaryReader br = new BinaryReader(fs);
-                    AssemblyInfo existingAssemblyInfo = new AssemblyInfo(br.ReadBytes(Int32.Parse(br.BaseStream.Length.ToString())));
+                    byte[] existingAssembly = br.ReadBytes(Int32.Parse(br.BaseStream.Length.ToString()));
                     br.Close();
+                    AssemblyInfo existingAssemblyInfo = new AssemblyInfo(existingAssembly);
 
                     if (existingAssemblyInfo.AssemblyFormat == this.AssemblyInfo.AssemblyFormat)
                     {
@@ -133,8 +134,6 @@ namespace S3PIWrapper.Assemblies
                     else
                     {
                         doExport = true;
-                        if (existingAssemblyInfo.Size == this.AssemblyInfo.Size)
-                        { doExport = false; } else { doExport = true; }
                     }
                 }
 
@@ -143,9 +142,10 @@ namespace S3PIWrapper.Assemblies
                     Console.Write("Assembly Needs Exporting: " + this.TGI.ToString());
                     try
                     {
+                        byte[] assembly = this.ScriptResource.Assembly.ReadBytes(Int32.Parse(this.ScriptResource.Assembly.BaseStream.Length.ToString()));
                         FileStream fs = new FileStream(exportFilepath, FileMode.Create, FileAccess.Write);
                         BinaryWriter bw = new BinaryWriter(fs);
-                        bw.Write(this.ScriptResource.Assembly.ReadBytes(Int32.Parse(this.ScriptResource.Assembly.BaseStream.Length.ToString())));
+                        bw.Write(assembly);
                         bw.Flush();
                         bw.Close();
                         IsExported = true;

@@ -516,6 +516,8 @@ namespace S3PIWrapper.Catalog
       MyResourceEntry.ResourceInstance = 0xF16B00BA8342F;
       MyResourceEntry.ResourceCompressed = 65535;
       MyResourceEntry.ResourceUnknown2 = 1;
+      // ResourceIndex stays -1 when the package holds no such table.
+      MyResourceEntry.ResourceIndex = -1;
 
       int i = 0;
 
@@ -535,13 +537,13 @@ namespace S3PIWrapper.Catalog
         }
       }
 
-      // Get the STBL file
+      // Get the STBL file; a package without it reads as an empty table
       IResource myResource = null;
-      myResource =  WrapperDealer.GetResource(1, CurrentPackage, resourceList[MyResourceEntry.ResourceIndex], false);
+      if (MyResourceEntry.ResourceIndex >= 0) myResource = WrapperDealer.GetResource(1, CurrentPackage, resourceList[MyResourceEntry.ResourceIndex], false);
 
       // The whole string table is read into memory, and the GUIDs are then found by scanning the
       // raw bytes instead of parsing the table.
-      BinaryReader reader = new BinaryReader(myResource.Stream);
+      BinaryReader reader = new BinaryReader(myResource == null ? new MemoryStream() : myResource.Stream);
       byte[] buffer = reader.ReadBytes((int)reader.BaseStream.Length);
       // BitConverter gives the host byte order, little-endian on Windows, which has to match how
       // the GUIDs are laid out in the table bytes.
@@ -610,8 +612,8 @@ namespace S3PIWrapper.Catalog
           char[] letterOfString = new char[(int)lengthOfStringSize];
           // Each byte becomes one char, so the high byte of each UTF-16 unit turns into '\0' and
           // is stripped below; non-Latin text keeps only its low bytes. The last byte of the range
-          // is never copied.
-          for (i = 0; i < lengthOfStringSize - 1; i++)
+          // is never copied, and an empty range copies nothing.
+          for (i = 0; i + 1 < lengthOfStringSize; i++)
           {
             letterOfString[i] = (char)buffer[nameStartingIndex + i];
           }
@@ -659,7 +661,7 @@ namespace S3PIWrapper.Catalog
           UInt32 lengthOfStringSize = BitConverter.ToUInt32(byteOfStringSize, 0) * 2;
           lengthOfStringSize = Math.Min(lengthOfStringSize, (UInt32)buffer.Length - descrStartingIndex);
           char[] letterOfString = new char[(int)lengthOfStringSize];
-          for (i = 0; i < lengthOfStringSize - 1; i++)
+          for (i = 0; i + 1 < lengthOfStringSize; i++)
           {
             letterOfString[i] = (char)buffer[descrStartingIndex + i];
           }

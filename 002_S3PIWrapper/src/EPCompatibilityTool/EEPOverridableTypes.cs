@@ -14,7 +14,7 @@ namespace S3PIWrapper.EPCompatibilityTool
     {
         private List<T> EPOverridableTypes;
 
-        int CurrentIndex;
+        int CurrentIndex = -1;
 
         public EEPOverridableTypes()
         {
@@ -82,13 +82,13 @@ namespace S3PIWrapper.EPCompatibilityTool
 
         #region IEnumerator
         /// <summary>
-        /// Reset sets the index to 0, and MoveNext increments before it checks, so the first
-        /// MoveNext after Reset skips element 0. foreach does not use this path, because
-        /// GetEnumerator returns the list's own enumerator.
+        /// Reset puts the index before element 0, and MoveNext increments before it checks, so the
+        /// first MoveNext yields element 0. foreach does not use this path, because GetEnumerator
+        /// returns the list's own enumerator.
         /// </summary>
         public void Reset()
         {
-            CurrentIndex = 0;
+            CurrentIndex = -1;
         }
 
         public object Current

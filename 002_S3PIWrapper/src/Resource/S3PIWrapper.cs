@@ -229,11 +229,14 @@ namespace S3PIWrapper.Resource
                 ResEntryIndex.ResourceUnknown2 = RIE.Unknown2;
                 ResEntryIndex.ResourceInstance = RIE.Instance;
                 GetResourceName(ref ResEntryIndex);
-                // Case-insensitive substring match; an empty search name matches every entry and
-                // shows one message each.
+                // Case-insensitive substring match; the first matching entry is shown and handed
+                // back to the caller.
                 if (ResEntryIndex.ResourceName.ToLower().Contains(ResourceEntryIndex.ResourceName.ToLower()))
                 {
-                    MessageBox.Show("Found: " + ResourceEntryIndex.ResourceName);
+                    MessageBox.Show("Found: " + ResEntryIndex.ResourceName);
+                    ResEntryIndex.ResourceIndex = ResIndex;
+                    ResourceEntryIndex = ResEntryIndex;
+                    return;
                 }
             }
         }
