@@ -20,8 +20,8 @@ namespace S3PIWrapper.ResourceDataParser
         Italian = 0x410,
         Norwegian = 0x414,
         Polish = 0x415,
-        Portuguese_Standard = 0x816,
-        Portuguese_Brazilian = 0x416,
+        Standard_Portuguese = 0x816,
+        Brazilian_Portuguese = 0x416,
         Russian = 0x419,
         Spanish = 0x40A,
         Swedish = 0x41D

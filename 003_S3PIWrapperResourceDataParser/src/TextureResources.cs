@@ -51,7 +51,7 @@ namespace S3PIWrapper.ResourceDataParser
             _DataStream = s;
             if (ResType != null)
             {
-                if (ResType != 0x00 || ResType != null)
+                if (ResType != 0x00 && ResType != null)
                 {
                     DDS_TYPE = (uint)ResType;
 

@@ -46,7 +46,7 @@ namespace LibraryTests
         }
 
         [Fact]
-        public void Sims2_reads_the_uninstall_string_and_maps_its_language_index()
+        public void Sims2_reads_the_uninstall_string_and_maps_its_language_index_and_each_pack_its_own_entry()
         {
             Fixtures.OnUiThread(() =>
             {
@@ -54,15 +54,24 @@ namespace LibraryTests
                     game.SetValue("UninstallString", @"C:\Games\The Sims 2\EAUninstall.exe");
                 using (RegistryKey language = Registry.LocalMachine.CreateSubKey(@"Software\EA GAMES\The Sims 2\1.0"))
                     language.SetValue("Language", 3);
+                using (RegistryKey familyFun = Registry.LocalMachine.CreateSubKey(Uninstall + "{6BDD9CE6-D0A6-478A-BAD3-BA6945E89EB0}"))
+                    familyFun.SetValue("DisplayName", "The Sims 2 Family Fun Stuff");
                 try
                 {
-                    GameDataType sims2 = new GameData(GameType.Sims2).Lookup(GameType.Sims2, "The Sims 2").GameData;
+                    GameData data = new GameData(GameType.Sims2);
+                    GameDataType sims2 = data.Lookup(GameType.Sims2, "The Sims 2").GameData;
                     Assert.True(sims2.GameMetrics.GameIsInstalled);
                     Assert.Equal(@"C:\Games\The Sims 2", sims2.GameMetrics.GamePath);
                     Assert.Equal("French", sims2.GameMetrics.GameLanguageName);
+                    // Installed without an UninstallString: no path; the next pack has its own codes.
+                    GameDataType familyFun = data.Lookup(GameType.Sims2, "The Sims 2 Family Fun Stuff").GameData;
+                    Assert.True(familyFun.GameMetrics.GameIsInstalled);
+                    Assert.Null(familyFun.GameMetrics.GamePath);
+                    Assert.False(data.Lookup(GameType.Sims2, "The Sims 2 Glamour Life Stuff").GameData.GameMetrics.GameIsInstalled);
                 }
                 finally
                 {
+                    Registry.LocalMachine.DeleteSubKeyTree(Uninstall + "{6BDD9CE6-D0A6-478A-BAD3-BA6945E89EB0}");
                     Registry.LocalMachine.DeleteSubKeyTree(Uninstall + "{8AB8D458-939E-403F-0097-9BA1C1F013D5}");
                     Registry.LocalMachine.DeleteSubKeyTree(@"Software\EA GAMES");
                 }

@@ -139,10 +139,18 @@ namespace LibraryTests
             Assert.Equal((50f, 0xABCDEFul), (saved.CommonBlock.Price, saved.CommonBlock.NameGUID));
             parser.UpdateTGIBlockAtIndex(0, "1", "2", "3");
             Assert.Equal(Rewritten, At(parser.DataStream, (uint)parser.TGIBlocksList[0].TGIIndex, 16));
+            parser.Price = 60f;
+            Assert.Equal(Rewritten, At(parser.DataStream, (uint)parser.TGIBlocksList[0].TGIIndex, 16));
+            Assert.Throws<FormatException>(() => parser.UpdateTGIBlockAtIndex(0, "XYZ", "2", "3"));
+
+            OBJDParser sameGuids = new OBJDParser(new MemoryStream(CatalogTests.CatalogBytes(5, 5, 1f, 0, 0, 0, 0)), 0x319E4F1D);
+            sameGuids.DescGUID = 9;
+            ObjectCatalogResource sameSaved = new ObjectCatalogResource(0, sameGuids.DataStream);
+            Assert.Equal((5ul, 9ul), (sameSaved.CommonBlock.NameGUID, sameSaved.CommonBlock.DescGUID));
         }
 
         [Fact]
-        public void CatalogParser_writes_a_table_for_each_language_and_reads_it_back()
+        public void CatalogParser_writes_a_table_for_each_language_and_reads_it_back_and_refuses_an_unnamed_one()
         {
             CatalogParser catalog = new CatalogParser(null) { CatalogNameGUID = 0x11, CatalogDescriptionGUID = 0x22, CatalogName = "Chair", CatalogDescription = "A chair" };
             catalog.CreateSTBLResource();
@@ -153,8 +161,13 @@ namespace LibraryTests
             Assert.Equal("STBL_FRENCH", french.LANG_ID_RESNAME);
             Assert.Equal((7ul << 56) | (Public_Shared_Data.PublicFunctions.Hash64Bit("00000000000000110000000000000022") >> 8), french.LANG_ID_INSTANCE);
 
+            CatalogParser accented = new CatalogParser(null) { CatalogNameGUID = 1, CatalogDescriptionGUID = 2, CatalogName = "Café", CatalogDescription = "Ωmega" };
+            accented.CreateSTBLResource();
+            CatalogParser accentedBack = new CatalogParser(accented.ResourceData[0].DataStream);
+            Assert.Equal(("Café", "Ωmega"), (accentedBack.CatalogName, accentedBack.CatalogDescription));
+
             CatalogParser unnamed = new CatalogParser(null) { CatalogNameGUID = 0x11, CatalogDescriptionGUID = 0x22 };
-            unnamed.CreateSTBLResource();
+            Assert.Throws<InvalidDataException>(() => unnamed.CreateSTBLResource());
             Assert.Equal(17, unnamed.ResourceData[0].DataStream.Length);
         }
 
@@ -202,6 +215,9 @@ namespace LibraryTests
             MemoryStream output = new MemoryStream();
             RDataParser.RDataOutput("= 000 ", output);
             Assert.Equal(" = _", Encoding.ASCII.GetString(output.ToArray()));
+            byte[] array = new byte[0];
+            RDataParser.RDataOutput("\t = 000", ref array);
+            Assert.Equal("\r\n     = _", Encoding.ASCII.GetString(array));
         }
 
         [Fact]

@@ -115,10 +115,13 @@ namespace CatalogResource
                     _TGIBlockList[Index.Value].TID = Convert.ToUInt32(Replacement_TID, 16);
                     _TGIBlockList[Index.Value].GID = Convert.ToUInt32(Replacement_GID, 16);
                     _TGIBlockList[Index.Value].I64 = Convert.ToUInt64(Replacement_I64, 16);
+                    // The base gets the same block, so a rebuild from it keeps the change.
+                    base.TGIBlocks[Index.Value] = new TGIBlock(0, OnResourceChanged, _TGIBlockList[Index.Value].TID, _TGIBlockList[Index.Value].GID, _TGIBlockList[Index.Value].I64);
+                    this.UpdateStream(true);
                 }
                 else { throw new Exception("An unexpected error occured while writing the stream.  Please check the inner exception."); }
             }
-            catch (Exception ex) { Console.WriteLine(ex.Message + "\n\n" + ex.StackTrace); }
+            catch (Exception ex) { Console.WriteLine(ex.Message + "\n\n" + ex.StackTrace); throw; }
         }
 
         private Boolean WriteByte(Byte[] data, UInt32? offset, MemoryStream Data)
@@ -204,8 +207,8 @@ namespace CatalogResource
             {
                 ((ObjectCatalogResource)(this)).CommonBlock.Name = "CatalogObjects/Name:" + value;
                 _ObjectID_Name = value;
-                // Passing false rebuilds MemStream from the base's serialized bytes, which drops
-                // any byte edits made directly to the stream.
+                // Passing false rebuilds MemStream from the base's serialized bytes and reads the
+                // TGI offsets again, since a name of another length can move them.
                 this.UpdateStream(false);
             }
         }
@@ -241,14 +244,11 @@ namespace CatalogResource
             get { GetGUIDIndexes(); var Value = ReadData(this._name_guid_index, S3PIWrapper.ResourceDataParser.CustomDataTypes.QWORD); return System.BitConverter.ToUInt64(Value, 0); }
             set
             {
-                // The offset is found again from the base's current GUID value before writing,
-                // because a rebuild of the stream can move it.
+                // The stream is rebuilt from the base, so the GUID lands in its own field even
+                // when its old bytes are zero, equal the description GUID or appear earlier.
                 GetGUIDIndexes();
                 ((ObjectCatalogResource)(this)).CommonBlock.NameGUID = value;
-                // UpdateData already pushes MemStream to the base, so the UpdateStream call after
-                // it does the same push a second time.
-                this.UpdateData(BitConverter.GetBytes(value), _name_guid_index);
-                this.UpdateStream(true);
+                this.UpdateStream(false);
             }
         }
 
@@ -259,8 +259,7 @@ namespace CatalogResource
             {
                 GetGUIDIndexes();
                 ((ObjectCatalogResource)(this)).CommonBlock.DescGUID = value;
-                this.UpdateData(BitConverter.GetBytes(value), _desc_guid_index);
-                this.UpdateStream(true);
+                this.UpdateStream(false);
             }
         }
 
@@ -629,7 +628,7 @@ namespace CatalogResource
             try
             {
                 if (UpdateBase) { base.stream = this.MemStream; }
-                else { this.MemStream = new MemoryStream(base.AsBytes); }
+                else { this.MemStream = new MemoryStream(base.AsBytes); StreamPosition = 0; ReadTGIBlockList(); }
             }
             catch (Exception ex) { Console.WriteLine(ex.Message + "\n\n" + ex.StackTrace); }
         }

@@ -72,8 +72,7 @@ namespace S3PIWrapper.ResourceDataParser.Parser
 
         /// <summary>
         /// The two enums are matched by member name, not by value. An unknown code or a name found
-        /// in only one enum returns 0, which is English. For example, Portuguese_Standard does not
-        /// match Standard_Portuguese.
+        /// in only one enum returns 0, which is English.
         /// </summary>
         private STBL_LANG_ID ConvertInstallerLangIDToGameLanguageID(UInt16 _INSTALLER_LANG_ID)
         {
@@ -247,7 +246,7 @@ namespace S3PIWrapper.ResourceDataParser.Parser
                 uint nameLength = reader.ReadUInt32();
                 uint nameLengthSect = nameLength * 2;
                 char[] name = new char[nameLengthSect];
-                name = reader.ReadChars(name.Length);
+                name = Encoding.Unicode.GetChars(reader.ReadBytes(name.Length));
                 // Strips the zero padding bytes from the text.
                 this.CatalogName = new string(name).Replace("\0", "");
 
@@ -255,7 +254,7 @@ namespace S3PIWrapper.ResourceDataParser.Parser
                 uint descriptionLength = reader.ReadUInt32();
                 uint descriptionLengthSect = descriptionLength * 2;
                 char[] description = new char[descriptionLengthSect];
-                description = reader.ReadChars(description.Length);
+                description = Encoding.Unicode.GetChars(reader.ReadBytes(description.Length));
                 this.CatalogDescription = new string(description).Replace("\0", "");
             }
             catch (Exception ex)
@@ -304,8 +303,7 @@ namespace S3PIWrapper.ResourceDataParser.Parser
 
         /// <summary>
         /// Writes the name entry and then the description entry. Each is an 8-byte ID, a 4-byte
-        /// character count, then 2 bytes per character, made of the character's low byte followed
-        /// by zero. For example, "Chair" takes 8 + 4 + 10 = 22 bytes.
+        /// character count, then 2 bytes per character, its UTF-16 code unit low byte first. For example, "Chair" takes 8 + 4 + 10 = 22 bytes.
         /// </summary>
         private void WriteEntry(MemoryStream DataStream, UInt32 offset, _LANG_ID_TYPE LANG_ID)
         {
@@ -331,12 +329,11 @@ namespace S3PIWrapper.ResourceDataParser.Parser
                     UInt32 nameLength = (uint)CatalogName.Length;
                     offset = UpdateData(BitConverter.GetBytes(nameLength), offset, DataStream);
 
-                    // Only the low byte of each UTF-16 character is kept, so characters above
-                    // U+00FF are not written as they are.
+                    // Each character is written as its two UTF-16 bytes, low byte first.
                     for (i = 0; i < nameLength; ++i)
                     {
                         byte[] _namebyteString = BitConverter.GetBytes(CatalogName[i]);
-                        offset = UpdateData(new byte[] { _namebyteString[0], 0x00 }, offset, DataStream);
+                        offset = UpdateData(_namebyteString, offset, DataStream);
                     }
                 }
             }
@@ -364,7 +361,7 @@ namespace S3PIWrapper.ResourceDataParser.Parser
                     for (i = 0; i < descriptionLength; ++i)
                     {
                         byte[] _descriptionbyteString = BitConverter.GetBytes(CatalogDescription[i]);
-                        offset = UpdateData(new byte[] { _descriptionbyteString[0], 0x00 }, offset, DataStream);
+                        offset = UpdateData(_descriptionbyteString, offset, DataStream);
                     }
                 }
             }
@@ -382,8 +379,8 @@ namespace S3PIWrapper.ResourceDataParser.Parser
             {
                 if (USING_DEFAULT_LANGUAGE && !USING_MULTIPLE_LANG_IDS)
                 {
-                    // An exception stops the loop and is only logged. Languages after the failing
-                    // one keep their previous streams.
+                    // An exception stops the loop, is logged and reaches the caller. Languages
+                    // after the failing one keep their previous streams.
                     for (int i = 0; i < _LANG_ID.Count; ++i)
                     {
                         _LANG_ID[i].DataStream = new MemoryStream();
@@ -395,6 +392,7 @@ namespace S3PIWrapper.ResourceDataParser.Parser
             catch (Exception ex)
             {
                 Console.WriteLine(ex.Message + "\n\n" + ex.StackTrace);
+                throw;
             }
         }
     }

@@ -135,7 +135,7 @@ namespace S3PIWrapper.ResourceDataParser.Parser
                 // Moves the top three bits of the second byte to bits 4–6 before they are merged
                 // with saturation.
                 byte _NHSB = (byte)((LPattern & 0xE0) >> 1);
-                byte b = (byte)((_NHSB & 0xE0) | s);
+                byte b = (byte)((_NHSB & 0x70) | s);
 
                 byte p = (byte)(LPattern & 0x1F);
 
@@ -164,7 +164,7 @@ namespace S3PIWrapper.ResourceDataParser.Parser
                     byte s = (byte)(LHSB & 0x07);
 
                     byte _NHSB = (byte)((LPattern & 0xE0) >> 1);
-                    byte b = (byte)((_NHSB & 0xE0) | s);
+                    byte b = (byte)((_NHSB & 0x70) | s);
 
                     byte p = (byte)(LPattern & 0x1F);
 
@@ -189,7 +189,7 @@ namespace S3PIWrapper.ResourceDataParser.Parser
                     byte _s = (byte)(LHSB & 0x07);
 
                     byte _NHSB = (byte)((LPattern & 0xE0) >> 1);
-                    byte b = (byte)((_NHSB & 0xE0) | _s);
+                    byte b = (byte)((_NHSB & 0x70) | _s);
 
                     byte p = (byte)(LPattern & 0x1F);
 
@@ -197,22 +197,24 @@ namespace S3PIWrapper.ResourceDataParser.Parser
                     _flatData[s + 0x01] += "|" + _s;
                     _flatData[s + 0x02] += "|" + b;
 
-                    // Each iteration overwrites h, s, b and p, so only the pattern from the last
-                    // entry in this run is recorded, after the loop.
+                    // Each level entry of this run is recorded under its own labels.
                     for (int k = t, l = 0x00; k < (0x26 + i); k += 0x04, ++l)
                     {
                         LHSB = reader.ReadByte();
                         LPattern = reader.ReadByte();
                         h = (byte)((LHSB & 0xF8) >> 3);
-                        s = (byte)(LHSB & 0x07);
+                        _s = (byte)(LHSB & 0x07);
 
                         _NHSB = (byte)((LPattern & 0xE0) >> 1);
-                        b = (byte)((_NHSB & 0xE0) | s);
+                        b = (byte)((_NHSB & 0x70) | _s);
 
                         p = (byte)(LPattern & 0x1F);
-                    }
 
-                    _flatData[t + 0x03] += "|" + p;
+                        _flatData[k + 0x00] += "|" + h;
+                        _flatData[k + 0x01] += "|" + _s;
+                        _flatData[k + 0x02] += "|" + b;
+                        _flatData[k + 0x03] += "|" + p;
+                    }
                 }
             }
 

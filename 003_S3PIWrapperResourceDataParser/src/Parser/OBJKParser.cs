@@ -214,8 +214,8 @@ namespace S3PIWrapper.ResourceDataParser.Parser
         /// </summary>
         public void UpdateTGIBlockAtIndex(int? Index, string Replacement_TID, string Replacement_GID, string Replacement_I64)
         {
-            // These argument checks sit outside the try block, so they reach the caller. Failures
-            // inside the try are only logged.
+            // These argument checks sit outside the try block. Failures inside the try are logged
+            // and passed on to the caller.
             if (!Index.HasValue)
             {
                 throw new System.ArgumentOutOfRangeException("Index must refer to a element in the TGI Block List.");
@@ -262,6 +262,7 @@ namespace S3PIWrapper.ResourceDataParser.Parser
             catch (Exception E)
             {
                 System.Console.WriteLine(E.Message + "\n\n" + E.StackTrace);
+                throw;
             }
         }
 

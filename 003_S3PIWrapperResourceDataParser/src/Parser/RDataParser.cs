@@ -172,10 +172,10 @@ namespace S3PIWrapper.ResourceDataParser.Parser
         }
 
         /// <summary>
-        /// Same grid walk and token rules as the stream overload, writing through a new
-        /// MemoryStream over the resized array each time.
+        /// Same grid walk and token rules as the stream overload, growing the caller's array by
+        /// each token's bytes.
         /// </summary>
-        public static void RDataOutput(string InputData, byte[] RDataArray)
+        public static void RDataOutput(string InputData, ref byte[] RDataArray)
         {
             try
             {
@@ -195,17 +195,19 @@ namespace S3PIWrapper.ResourceDataParser.Parser
                     switch (OperandOne)
                     {
                         case ' ':
-                            // Array.Resize creates a new array. Because the parameter is passed by
-                            // value, the caller's array does not receive these bytes.
+                            // Array.Resize creates a new array, which reaches the caller through
+                            // the ref parameter; each token is written after the earlier ones.
                             Array.Resize(ref RDataArray, RDataArray.Length + 1);
                             MemoryStream a = new MemoryStream(RDataArray);
+                            a.Position = RDataArray.Length - 1;
                             a.WriteByte(0x20);
                             INPUT_DATA_LENGTH -= 1;
                             ++COUNTER;
                             break;
                         case '\t':
-                            Array.Resize(ref RDataArray, RDataArray.Length + 1);
+                            Array.Resize(ref RDataArray, RDataArray.Length + 6);
                             MemoryStream b = new MemoryStream(RDataArray);
+                            b.Position = RDataArray.Length - 6;
                             b.WriteByte(0x0D);
                             b.WriteByte(0x0A);
                             b.WriteByte(0x20);
@@ -216,8 +218,9 @@ namespace S3PIWrapper.ResourceDataParser.Parser
                             ++COUNTER;
                             break;
                         case '=':
-                            Array.Resize(ref RDataArray, RDataArray.Length + 1);
+                            Array.Resize(ref RDataArray, RDataArray.Length + 3);
                             MemoryStream c = new MemoryStream(RDataArray);
+                            c.Position = RDataArray.Length - 3;
                             c.WriteByte(0x20);
                             c.WriteByte(0x3D);
                             c.WriteByte(0x20);
@@ -225,8 +228,9 @@ namespace S3PIWrapper.ResourceDataParser.Parser
                             ++COUNTER;
                             break;
                         case '+':
-                            Array.Resize(ref RDataArray, RDataArray.Length + 1);
+                            Array.Resize(ref RDataArray, RDataArray.Length + 3);
                             MemoryStream d = new MemoryStream(RDataArray);
+                            d.Position = RDataArray.Length - 3;
                             d.WriteByte(0x20);
                             d.WriteByte(0x2B);
                             d.WriteByte(0x20);
@@ -234,8 +238,9 @@ namespace S3PIWrapper.ResourceDataParser.Parser
                             ++COUNTER;
                             break;
                         case '-':
-                            Array.Resize(ref RDataArray, RDataArray.Length + 1);
+                            Array.Resize(ref RDataArray, RDataArray.Length + 3);
                             MemoryStream e = new MemoryStream(RDataArray);
+                            e.Position = RDataArray.Length - 3;
                             e.WriteByte(0x20);
                             e.WriteByte(0x2D);
                             e.WriteByte(0x20);
@@ -243,8 +248,9 @@ namespace S3PIWrapper.ResourceDataParser.Parser
                             ++COUNTER;
                             break;
                         case '^':
-                            Array.Resize(ref RDataArray, RDataArray.Length + 1);
+                            Array.Resize(ref RDataArray, RDataArray.Length + 3);
                             MemoryStream f = new MemoryStream(RDataArray);
+                            f.Position = RDataArray.Length - 3;
                             f.WriteByte(0x20);
                             f.WriteByte(0x5E);
                             f.WriteByte(0x20);
@@ -252,8 +258,9 @@ namespace S3PIWrapper.ResourceDataParser.Parser
                             ++COUNTER;
                             break;
                         case '|':
-                            Array.Resize(ref RDataArray, RDataArray.Length + 1);
+                            Array.Resize(ref RDataArray, RDataArray.Length + 3);
                             MemoryStream g = new MemoryStream(RDataArray);
+                            g.Position = RDataArray.Length - 3;
                             g.WriteByte(0x20);
                             g.WriteByte(0x7C);
                             g.WriteByte(0x20);
@@ -261,8 +268,9 @@ namespace S3PIWrapper.ResourceDataParser.Parser
                             ++COUNTER;
                             break;
                         case '.':
-                            Array.Resize(ref RDataArray, RDataArray.Length + 1);
+                            Array.Resize(ref RDataArray, RDataArray.Length + 3);
                             MemoryStream h = new MemoryStream(RDataArray);
+                            h.Position = RDataArray.Length - 3;
                             h.WriteByte(0x20);
                             h.WriteByte(0x2E);
                             h.WriteByte(0x20);
@@ -276,6 +284,7 @@ namespace S3PIWrapper.ResourceDataParser.Parser
                             {
                                 Array.Resize(ref RDataArray, RDataArray.Length + 1);
                                 MemoryStream i = new MemoryStream(RDataArray);
+                                i.Position = RDataArray.Length - 1;
                                 i.WriteByte(0x5F);
                                 INPUT_DATA_LENGTH -= 3;
                             }
@@ -287,6 +296,7 @@ namespace S3PIWrapper.ResourceDataParser.Parser
                             {
                                 Array.Resize(ref RDataArray, RDataArray.Length + 3);
                                 MemoryStream j = new MemoryStream(RDataArray);
+                                j.Position = RDataArray.Length - 3;
                                 j.WriteByte(0x20);
                                 j.WriteByte((byte)OperandOne);
                                 j.WriteByte((byte)OperandTwo);
@@ -297,12 +307,14 @@ namespace S3PIWrapper.ResourceDataParser.Parser
                                 OperandFour = Strings.Mid(InputData, (((HEIGHT_COUNTER * 44) + (COUNTER * 2)) + 4), 1).ToCharArray()[0];
                                 Array.Resize(ref RDataArray, RDataArray.Length + 4);
                                 MemoryStream k = new MemoryStream(RDataArray);
+                                k.Position = RDataArray.Length - 4;
 
                                 if (OperandFour == '/')
                                 {
                                     k.WriteByte((byte)OperandOne);
                                     k.WriteByte((byte)OperandTwo);
                                     k.WriteByte((byte)OperandThree);
+                                    Array.Resize(ref RDataArray, RDataArray.Length - 1);
                                     INPUT_DATA_LENGTH -= 3;
                                 }
                                 else

@@ -90,12 +90,12 @@ namespace S3PIWrapper.ResourceDataParser.Parser
                     _GENERIC_STBL_DATA = new _GENERIC_STBL_DATA_TYPE();
                     _GENERIC_STBL_DATA.GUID = reader.ReadUInt64(); //Key
                     uint tmp = reader.ReadUInt32();//Length
-                    // Doubled length plus removal of the zeros decodes only ASCII UTF-16 text;
-                    // "this" gives 8 chars, which become "this".
-                    uint STBL_ENTRY_LENGTH = (tmp) * 2; //The amount of chars you will read. i.e. "this" = 4, but there are four more hex 0x00 on the end - thus the length value is 8; Notice how all strings end on 0x00 in hex to determine the current string has ended?
+                    // The length counts UTF-16 characters, so twice as many bytes are read and
+                    // decoded as UTF-16.
+                    uint STBL_ENTRY_LENGTH = (tmp) * 2; //The amount of bytes you will read: two per UTF-16 character, i.e. "this" = 4 characters, 8 bytes.
 
                     char[] HEXSTRING = new char[STBL_ENTRY_LENGTH];
-                    HEXSTRING = reader.ReadChars(HEXSTRING.Length);
+                    HEXSTRING = System.Text.Encoding.Unicode.GetChars(reader.ReadBytes(HEXSTRING.Length));
 
                     string TmpString = new string(HEXSTRING);
                     TmpString = TmpString.Replace("\0", ""); //This determines the correct length of the string -> masively crucial ;)

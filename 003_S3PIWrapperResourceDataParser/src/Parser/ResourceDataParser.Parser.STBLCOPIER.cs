@@ -87,14 +87,12 @@ namespace S3PIWrapper.ResourceDataParser.Parser
                     _GENERIC_STBL_DATA = new _GENERIC_STBL_DATA_TYPE();
                     _GENERIC_STBL_DATA.GUID = reader.ReadUInt64(); //Key
                     uint tmp = reader.ReadUInt32();//Length
-                    // Doubles the length to read that many chars, which relies on the reader's
-                    // default UTF-8 decoding seeing UTF-16 text as one char per byte plus a zero.
-                    // For example "this" has length 4, so 8 chars are read, and removing the zeros
-                    // leaves "this". Non-ASCII text does not survive this.
-                    uint STBL_ENTRY_LENGTH = (tmp) * 2; //The amount of chars you will read. i.e. "this" = 4, but there are four more hex 0x00 on the end - thus the length value is 8; Notice how all strings end on 0x00 in hex to determine the current string has ended?
+                    // The length counts UTF-16 characters, so twice as many bytes are read and
+                    // decoded as UTF-16.
+                    uint STBL_ENTRY_LENGTH = (tmp) * 2; //The amount of bytes you will read: two per UTF-16 character, i.e. "this" = 4 characters, 8 bytes.
 
                     char[] HEXSTRING = new char[STBL_ENTRY_LENGTH];
-                    HEXSTRING = reader.ReadChars(HEXSTRING.Length);
+                    HEXSTRING = System.Text.Encoding.Unicode.GetChars(reader.ReadBytes(HEXSTRING.Length));
 
                     string TmpString = new string(HEXSTRING);
                     // Removing every zero also removes any intended zero chars inside the text.

@@ -80,9 +80,8 @@ namespace S3PIWrapper.SimsGameData.Sims2
             // Stuff packs use their own key family, so their numbers can repeat those of the
             // expansions without clashing.
             sims2 = new GameDataType(GameType.Sims2, new KeyType(ExpansionKeyType.Sims2_StuffPacks, (uint)1, "FFF"), "The Sims 2 Family Fun Stuff", new ReleaseDateHelper.ExpansionReleaseDate(new DateTime(2006, 4, 13)), tempProdGuid);
-            m_GameListData.Add(sims2);
-            // This entry reuses the list from the entry above, so both hold the same product-code
-            // list instance.
+            m_GameListData.Add(sims2); tempProdGuid = new List<ProductGuidType>();
+            // No product code is known for this entry, so its install is found by display name.
             sims2 = new GameDataType(GameType.Sims2, new KeyType(ExpansionKeyType.Sims2_StuffPacks, (uint)2, "GLF"), "The Sims 2 Glamour Life Stuff", new ReleaseDateHelper.ExpansionReleaseDate(new DateTime(2006, 8, 31)), tempProdGuid);
             m_GameListData.Add(sims2); tempProdGuid = new List<ProductGuidType>();
             tempProdGuid.Add(new ProductGuidType("EAA38532-7AD0-4F78-918A-4F4F02096ECE"));

@@ -288,6 +288,7 @@ namespace S3PIWrapper.SimsGameData.DataTypes.HelperTypes.RegisteryQuerierHelper
 
                                     //Gathers all subkeys within the Secondary Key Charicteristics Path: Uninstall\
                                     String[] UninstallKeys32bit = Uninstall32bitKey.GetSubKeyNames();
+                                    Uninstall32bitKey.Close();
 
                                     //Loop through the sub keys
                                     foreach (String subkey in UninstallKeys32bit)
@@ -346,6 +347,7 @@ namespace S3PIWrapper.SimsGameData.DataTypes.HelperTypes.RegisteryQuerierHelper
 
                                     //Gathers all subkeys within the Secondary Key Charicteristics Path: Uninstall\
                                     String[] UninstallKeys64bit = Uninstall64bitKey.GetSubKeyNames();
+                                    Uninstall64bitKey.Close();
 
                                     //Loop through the sub keys
                                     foreach (String subkey in UninstallKeys64bit)
@@ -416,6 +418,7 @@ namespace S3PIWrapper.SimsGameData.DataTypes.HelperTypes.RegisteryQuerierHelper
 
                         //Gathers all subkeys within the Secondary Key Charicteristics Path: Uninstall\
                         String[] UninstallKeys32bit = Uninstall32bitKey.GetSubKeyNames();
+                        Uninstall32bitKey.Close();
 
                         //Loop through the sub keys
                         foreach (String subkey in UninstallKeys32bit)
@@ -430,6 +433,7 @@ namespace S3PIWrapper.SimsGameData.DataTypes.HelperTypes.RegisteryQuerierHelper
 
                             //Find the DisplayName in the sub directory.
                             String GameName = (String)tmpKey.GetValue("DisplayName");
+                            tmpKey.Close();
 
                             ConsoleLogger.LogMessage(new StackTrace(true), "tmpKey (DisplayName): " + GameName, false);
                             // This is where we parse for the Sims2/Sims3/Sims2U name
@@ -500,6 +504,7 @@ namespace S3PIWrapper.SimsGameData.DataTypes.HelperTypes.RegisteryQuerierHelper
 
                         //Gathers all subkeys within the Secondary Key Charicteristics Path: Uninstall\
                         String[] UninstallKeys64bit = Uninstall64bitKey.GetSubKeyNames();
+                        Uninstall64bitKey.Close();
 
                         //Loop through the sub keys
                         foreach (String subkey in UninstallKeys64bit)
@@ -512,6 +517,7 @@ namespace S3PIWrapper.SimsGameData.DataTypes.HelperTypes.RegisteryQuerierHelper
 
                             //Find the DisplayName in the sub directory.
                             String GameName = (String)tmpKey.GetValue("DisplayName");
+                            tmpKey.Close();
                             
                             ConsoleLogger.LogMessage(new StackTrace(true), "tmpKey (DisplayName): " + GameName, false);
 
@@ -643,21 +649,21 @@ namespace S3PIWrapper.SimsGameData.DataTypes.HelperTypes.RegisteryQuerierHelper
                 case GameType.Sims2:
                     switch (GetOSProcessorArchitecture())
                     {
-                        // A missing value makes the "as string" cast null, and the following
-                        // ToString throws.
+                        // A missing value makes the "as string" cast null, and the path stays
+                        // null, as for Sims3.
                         case "x86":
                             // UninstallString: C:\Program Files (x86)\Electronic Arts\The Sims 2\EAUninstall.exe
 
                             return (Registry.GetValue(REGKEY_UNINSTALL_32BIT 
                                 + GAME_UNINSTALL_PRODUCT_CODE, REGKEY_INSTALLLOCATIONKEY_SIMS2, false) as string)
-                                .ToString().Replace("\\EAUninstall.exe", "");
+                                ?.ToString().Replace("\\EAUninstall.exe", "");
                             
                         case "x64":
                             // UninstallString: C:\Program Files (x86)\Electronic Arts\The Sims 2\EAUninstall.exe
 
                             return (Registry.GetValue(REGKEY_UNINSTALL_64BIT 
                                 + GAME_UNINSTALL_PRODUCT_CODE, REGKEY_INSTALLLOCATIONKEY_SIMS2, false) as string)
-                                .ToString().Replace("\\EAUninstall.exe", "");
+                                ?.ToString().Replace("\\EAUninstall.exe", "");
 
                         // Unreachable, because GetOSProcessorArchitecture maps every non-x86 value
                         // to "x64".
@@ -666,7 +672,7 @@ namespace S3PIWrapper.SimsGameData.DataTypes.HelperTypes.RegisteryQuerierHelper
                             
                             return (Registry.GetValue(REGKEY_UNINSTALL_64BIT 
                                 + GAME_UNINSTALL_PRODUCT_CODE, REGKEY_INSTALLLOCATIONKEY_SIMS2, false) as string)
-                                .ToString().Replace("\\EAUninstall.exe", "");
+                                ?.ToString().Replace("\\EAUninstall.exe", "");
                         
                         default:
                             //An error occured return and pass a N/A value for the game path.
@@ -756,7 +762,7 @@ namespace S3PIWrapper.SimsGameData.DataTypes.HelperTypes.RegisteryQuerierHelper
                     return S3PIWrapper.ResourceDataParser.INSTALLER_LANG_ID.Russian;
                     
                 case (14): //Portuguese
-                    return S3PIWrapper.ResourceDataParser.INSTALLER_LANG_ID.Portuguese_Standard;
+                    return S3PIWrapper.ResourceDataParser.INSTALLER_LANG_ID.Standard_Portuguese;
 
                 case (15):
                     return S3PIWrapper.ResourceDataParser.INSTALLER_LANG_ID.ENG_US;

@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 
 
 namespace S3PIWrapper.SimsGameData.DataTypes.HelperTypes.ReleaseDateHelper
@@ -66,15 +67,15 @@ namespace S3PIWrapper.SimsGameData.DataTypes.HelperTypes.ReleaseDateHelper
             List<string> reults = new List<string>();
             if (HaveNorthAmerican)
                 if (FormattingControlChars != "")
-                    reults.Add("\n" + FormattingControlChars + "NA: " + NorthAmericanRelease.ToString("MM/dd/yyyy"));
+                    reults.Add("\n" + FormattingControlChars + "NA: " + NorthAmericanRelease.ToString("MM/dd/yyyy", CultureInfo.InvariantCulture));
                 else
-                    reults.Add("\nNA: " + NorthAmericanRelease.ToString("MM/dd/yyyy"));
+                    reults.Add("\nNA: " + NorthAmericanRelease.ToString("MM/dd/yyyy", CultureInfo.InvariantCulture));
             if (HaveEuropean)
                 if (FormattingControlChars != "")
-                    reults.Add("\n" + FormattingControlChars + "EU: " + EuropeanRelease.ToString("MM/dd/yyyy"));
+                    reults.Add("\n" + FormattingControlChars + "EU: " + EuropeanRelease.ToString("MM/dd/yyyy", CultureInfo.InvariantCulture));
 
                 else
-                    reults.Add("\nEU: " + EuropeanRelease.ToString("MM/dd/yyyy"));
+                    reults.Add("\nEU: " + EuropeanRelease.ToString("MM/dd/yyyy", CultureInfo.InvariantCulture));
 
             // When neither date is set the result is "Unspecified", not an empty string.
             if (reults.Count > 0)
@@ -96,14 +97,14 @@ namespace S3PIWrapper.SimsGameData.DataTypes.HelperTypes.ReleaseDateHelper
             List<string> reults = new List<string>();
             if (HaveNorthAmerican)
                 if (FormattingControlChars != "")
-                    reults.Add("\n" + FormattingControlChars + "NA: " + NorthAmericanRelease.ToString("MM/dd/yyyy"));
+                    reults.Add("\n" + FormattingControlChars + "NA: " + NorthAmericanRelease.ToString("MM/dd/yyyy", CultureInfo.InvariantCulture));
                 else
-                    reults.Add("\nNA: " + NorthAmericanRelease.ToString("MM/dd/yyyy"));
+                    reults.Add("\nNA: " + NorthAmericanRelease.ToString("MM/dd/yyyy", CultureInfo.InvariantCulture));
             if (HaveEuropean)
                 if (FormattingControlChars != "")
-                    reults.Add("\n" + FormattingControlChars + "EU: " + EuropeanRelease.ToString("MM/dd/yyyy"));
+                    reults.Add("\n" + FormattingControlChars + "EU: " + EuropeanRelease.ToString("MM/dd/yyyy", CultureInfo.InvariantCulture));
                 else
-                    reults.Add("\nEU: " + EuropeanRelease.ToString("MM/dd/yyyy"));
+                    reults.Add("\nEU: " + EuropeanRelease.ToString("MM/dd/yyyy", CultureInfo.InvariantCulture));
 
             if (reults.Count > 0)
             {
