@@ -246,7 +246,6 @@ namespace CatalogResource
             {
                 // The stream is rebuilt from the base, so the GUID lands in its own field even
                 // when its old bytes are zero, equal the description GUID or appear earlier.
-                GetGUIDIndexes();
                 ((ObjectCatalogResource)(this)).CommonBlock.NameGUID = value;
                 this.UpdateStream(false);
             }
@@ -257,7 +256,6 @@ namespace CatalogResource
             get { this.GetGUIDIndexes(); var Value = ReadData(this._desc_guid_index, S3PIWrapper.ResourceDataParser.CustomDataTypes.QWORD); return System.BitConverter.ToUInt64(Value, 0); }
             set
             {
-                GetGUIDIndexes();
                 ((ObjectCatalogResource)(this)).CommonBlock.DescGUID = value;
                 this.UpdateStream(false);
             }
