@@ -18,22 +18,22 @@ Partial Class DebugConsoleControl
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Me.components = New System.ComponentModel.Container()
-        Me.DebugLogOuput = New System.Windows.Forms.ListView()
+        Me.DebugLogOutput = New System.Windows.Forms.ListView()
         Me.AutoScrollTimer = New System.Windows.Forms.Timer(Me.components)
         Me.colLoggedData = New System.Windows.Forms.ColumnHeader()
         Me.AutoColumnSizeTimer = New System.Windows.Forms.Timer(Me.components)
         Me.SuspendLayout()
         '
-        'DebugLogOuput
+        'DebugLogOutput
         '
-        Me.DebugLogOuput.Columns.AddRange(New System.Windows.Forms.ColumnHeader() {Me.colLoggedData})
-        Me.DebugLogOuput.Dock = System.Windows.Forms.DockStyle.Fill
-        Me.DebugLogOuput.Location = New System.Drawing.Point(0, 0)
-        Me.DebugLogOuput.Name = "DebugLogOuput"
-        Me.DebugLogOuput.Size = New System.Drawing.Size(426, 322)
-        Me.DebugLogOuput.TabIndex = 0
-        Me.DebugLogOuput.UseCompatibleStateImageBehavior = False
-        Me.DebugLogOuput.View = System.Windows.Forms.View.Details
+        Me.DebugLogOutput.Columns.AddRange(New System.Windows.Forms.ColumnHeader() {Me.colLoggedData})
+        Me.DebugLogOutput.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.DebugLogOutput.Location = New System.Drawing.Point(0, 0)
+        Me.DebugLogOutput.Name = "DebugLogOutput"
+        Me.DebugLogOutput.Size = New System.Drawing.Size(426, 322)
+        Me.DebugLogOutput.TabIndex = 0
+        Me.DebugLogOutput.UseCompatibleStateImageBehavior = False
+        Me.DebugLogOutput.View = System.Windows.Forms.View.Details
         '
         'colLoggedData
         '
@@ -48,13 +48,13 @@ Partial Class DebugConsoleControl
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
-        Me.Controls.Add(Me.DebugLogOuput)
+        Me.Controls.Add(Me.DebugLogOutput)
         Me.Name = "DebugConsoleControl"
         Me.Size = New System.Drawing.Size(426, 322)
         Me.ResumeLayout(False)
 
     End Sub
-    Friend WithEvents DebugLogOuput As System.Windows.Forms.ListView
+    Friend WithEvents DebugLogOutput As System.Windows.Forms.ListView
     Friend WithEvents AutoScrollTimer As System.Windows.Forms.Timer
     Friend WithEvents colLoggedData As System.Windows.Forms.ColumnHeader
     Friend WithEvents AutoColumnSizeTimer As System.Windows.Forms.Timer

@@ -202,7 +202,7 @@ Partial Public Class DebugConsoleControl
             ' Callers can poll DebugLogUpdated to see whether entries were added since the last
             ' read.
             DebugLogUpdated = False 'Log is being retrieved, so it is no longer updated
-            Return DebugLogOuput
+            Return DebugLogOutput
         End Get
     End Property
     ''' <summary>
@@ -259,12 +259,12 @@ Partial Public Class DebugConsoleControl
         ' _LogMessage is never assigned after its initializer, so this adds an empty separator row
         ' before each entry.
         LogData(_LogMessage)
-        Dim StackFrump As StackFrame = MessageStacktrace.GetFrame(0)
+        Dim MessageFrame As StackFrame = MessageStacktrace.GetFrame(0)
         Try
             'Get Helper Info First
-            LogData(LogIndex & ": " & lasttimestamp & ": " & "Method Name:" & StackFrump.GetMethod.Name)
-            LogData(LogIndex & ": " & lasttimestamp & ": " & "File Name: " & StackFrump.GetFileName)
-            LogData(LogIndex & ": " & lasttimestamp & ": " & "Line Number: " & StackFrump.GetFileLineNumber)
+            LogData(LogIndex & ": " & lasttimestamp & ": " & "Method Name:" & MessageFrame.GetMethod.Name)
+            LogData(LogIndex & ": " & lasttimestamp & ": " & "File Name: " & MessageFrame.GetFileName)
+            LogData(LogIndex & ": " & lasttimestamp & ": " & "Line Number: " & MessageFrame.GetFileLineNumber)
             LogData(LogIndex & ": " & lasttimestamp & ": " & "Message: " & Message)
         Catch ex As Exception
 
@@ -283,10 +283,10 @@ Partial Public Class DebugConsoleControl
                     'Get Callstack if desired
                     'Just get the calling methods' info
                     For i = 1 To 6
-                        StackFrump = MessageStacktrace.GetFrame(i)
-                        LogData(LogIndex & ": " & lasttimestamp & ": " & "Method Name:" & StackFrump.GetMethod.Name)
-                        LogData(LogIndex & ": " & lasttimestamp & ": " & "File Name: " & StackFrump.GetFileName)
-                        LogData(LogIndex & ": " & lasttimestamp & ": " & "Line Number: " & StackFrump.GetFileLineNumber)
+                        MessageFrame = MessageStacktrace.GetFrame(i)
+                        LogData(LogIndex & ": " & lasttimestamp & ": " & "Method Name:" & MessageFrame.GetMethod.Name)
+                        LogData(LogIndex & ": " & lasttimestamp & ": " & "File Name: " & MessageFrame.GetFileName)
+                        LogData(LogIndex & ": " & lasttimestamp & ": " & "Line Number: " & MessageFrame.GetFileLineNumber)
                         LogData(LogIndex & ": " & lasttimestamp & ": " & "Message: " & "Method in Call Stack.")
                         _LogMessageSize = _LogMessageSize + 1
                         LogData(LogIndex & ": " & lasttimestamp & ": " & "")
@@ -301,12 +301,12 @@ Partial Public Class DebugConsoleControl
         DebugLogUpdated = True
     End Sub
     Private Sub LogData(ByVal Message As String)
-        DebugLogOuput.Items.Add(Message)
+        DebugLogOutput.Items.Add(Message)
         ' An added row is scrolled into view when AutoScrollLogEntries is set, once the list has a
         ' window. A list that was never shown has none, and Mono would make one (from whatever
         ' thread logs, the finalizer's too) only to fail scrolling it.
-        If AutoScrollLogEntries AndAlso DebugLogOuput.IsHandleCreated Then
-            DebugLogOuput.Items(DebugLogOuput.Items.Count - 1).EnsureVisible()
+        If AutoScrollLogEntries AndAlso DebugLogOutput.IsHandleCreated Then
+            DebugLogOutput.Items(DebugLogOutput.Items.Count - 1).EnsureVisible()
         End If
     End Sub
     Private Sub DebugConsoleControl_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
@@ -317,7 +317,7 @@ Partial Public Class DebugConsoleControl
         If AutoScrollLogEntries Then
             'Automatically scrolls to the end of the listview
             Try
-                DebugLogOuput.Items(DebugLogOuput.Items.Count - 1).EnsureVisible()
+                DebugLogOutput.Items(DebugLogOutput.Items.Count - 1).EnsureVisible()
             Catch ex As Exception
 
             End Try
@@ -329,7 +329,7 @@ Partial Public Class DebugConsoleControl
     ''' </summary>
     Private Sub AutoColumnSizeTimer_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AutoColumnSizeTimer.Tick
         'Automatically adjust the size of the columns
-        DebugLogOuput.Columns(0).Width = Me.Width - 50
+        DebugLogOutput.Columns(0).Width = Me.Width - 50
     End Sub
     Public Sub AutoWriteLogFile(ByVal ApplicationPath As String, ByVal LogFolder As String, ByVal ApplicationName As String)
         '*****************************************************************************************
@@ -363,8 +363,8 @@ Partial Public Class DebugConsoleControl
             ' Millisecond resolution keeps two writes in the same second from picking the same
             ' name, since FileMode.Create would overwrite an existing file.
             NewPath = DirectoryPath & "\" & Date.Now.ToString("MM_dd_yyyy_hh_mm_ss_fff_tt__") & ApplicationName & ".log"
-            Dim TheFile As FileStream = New FileStream(NewPath, FileMode.Create)
-            Dim DroppedOut As StreamWriter = New StreamWriter(TheFile)
+            Dim LogFileStream As FileStream = New FileStream(NewPath, FileMode.Create)
+            Dim LogWriter As StreamWriter = New StreamWriter(LogFileStream)
             Dim i As Integer = 0
 
             ' This entry is added before the rows are copied, so the file contains its own
@@ -375,12 +375,12 @@ Partial Public Class DebugConsoleControl
             ' Reading DebugLog sets DebugLogUpdated back to False, which undoes the True set by
             ' the LogMessage call above.
             For i = 0 To DebugLog.Items.Count - 1
-                DroppedOut.WriteLine(DebugLog.Items(i).Text)
+                LogWriter.WriteLine(DebugLog.Items(i).Text)
 
             Next i
 
-            ' Closing the writer flushes the buffered lines and also closes TheFile.
-            DroppedOut.Close()
+            ' Closing the writer flushes the buffered lines and also closes LogFileStream.
+            LogWriter.Close()
         Catch ex As Exception
             MessageBox.Show(ex.Message + vbCrLf + vbCrLf + ex.StackTrace)
         End Try
@@ -415,19 +415,19 @@ Partial Public Class DebugConsoleControl
             ' The same timestamped naming as in AutoWriteLogFile is used, so both methods write
             ' files that sort together.
             NewPath = DirectoryPath & "\" & Date.Now.ToString("MM_dd_yyyy_hh_mm_ss_fff_tt__") & ApplicationName & ".log"
-            Dim TheFile As FileStream = New FileStream(NewPath, FileMode.Create)
-            Dim DroppedOut As StreamWriter = New StreamWriter(TheFile)
+            Dim LogFileStream As FileStream = New FileStream(NewPath, FileMode.Create)
+            Dim LogWriter As StreamWriter = New StreamWriter(LogFileStream)
             Dim i As Integer = 0
 
             LogMessage(New System.Diagnostics.StackTrace(True), "Debug Log Written to File: " & NewPath)
 
 
             For i = 0 To DebugLog.Items.Count - 1
-                DroppedOut.WriteLine(DebugLog.Items(i).Text)
+                LogWriter.WriteLine(DebugLog.Items(i).Text)
 
             Next i
 
-            DroppedOut.Close()
+            LogWriter.Close()
             MessageBox.Show("Log written to: " & NewPath)
         Catch ex As Exception
             MessageBox.Show(ex.Message + vbCrLf + vbCrLf + ex.StackTrace)
