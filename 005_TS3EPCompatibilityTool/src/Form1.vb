@@ -2,7 +2,6 @@
 
 Imports System.ComponentModel
 Imports System.IO
-Imports System.StringComparer
 
 Imports S3PIWrapper
 Imports S3PIWrapper.EPCompatibilityTool
@@ -178,7 +177,7 @@ Public Class Form1
                     g.Dispose()
                     ' Check boxes start unchecked, so an expansion's code enters EPConversionCode
                     ' only when the user ticks it.
-                    AddHandler check.CheckedChanged, AddressOf Me.EPSelector_RadioBtn_CheckChanged
+                    AddHandler check.CheckedChanged, AddressOf Me.EPSelector_CheckBox_CheckChanged
                     check.Width = CheckSize.ToSize().Width + 25
 
                     flow_EpSelector.Controls.Add(check)
@@ -197,7 +196,7 @@ Public Class Form1
     ''' Each check box's Tag holds its game's lookup code. Ticking adds that code to
     ''' EPConversionCode and unticking removes it.
     ''' </summary>
-    Private Sub EPSelector_RadioBtn_CheckChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub EPSelector_CheckBox_CheckChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Try
             Dim GenericCheckBox As CheckBox = CType(sender, CheckBox)
             Dim EPFlag As String = CType(GenericCheckBox.Tag, String)
@@ -223,9 +222,9 @@ Public Class Form1
     ''' </summary>
     Private Sub EPBaseSelector_RadioBtn_CheckChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Try
-            Dim GenericCheckBox As RadioButton = CType(sender, RadioButton)
-            Dim EPFlag As String = CType(GenericCheckBox.Tag, String)
-            If GenericCheckBox.Checked Then
+            Dim BaseRadio As RadioButton = CType(sender, RadioButton)
+            Dim EPFlag As String = CType(BaseRadio.Tag, String)
+            If BaseRadio.Checked Then
                 If Not EPConversionCode.Contains(EPFlag) Then
                     EPConversionCode.Add(EPFlag)
                     ConsoleLogger.LogMessage(New StackTrace(True), "Adding EPFlag: " & EPFlag & " to EPConversionCode.", False)
@@ -265,45 +264,45 @@ Public Class Form1
         ' pauses, for example 10 seconds for 50 packages.
         Threading.Thread.Sleep(100)
         ' Do the conversion
-        Dim bool_Converted As Boolean = CompatibilityTool.ConvertPackage(Me, txtStatus)
+        Dim Converted As Boolean = CompatibilityTool.ConvertPackage(Me, txtStatus)
 
         ' Update the user 
-        If bool_Converted Then
-            Dim IntegerText As String = ""
+        If Converted Then
+            Dim EPCodeText As String = ""
             ' This joins the codes with commas, so three codes A, B and C become "A,B,C", and a
             ' single code is shown alone.
-            For Each [integer] As String In CompatibilityTool.ConvertedEPCode
+            For Each EPCode As String In CompatibilityTool.ConvertedEPCode
                 ' Need to add a comma for every value added but the first
                 If CompatibilityTool.ConvertedEPCode.Count > 1 Then
-                    If CompatibilityTool.ConvertedEPCode.IndexOf([integer]) = 0 Then
+                    If CompatibilityTool.ConvertedEPCode.IndexOf(EPCode) = 0 Then
                         ' it is the first value and therefore no comma
-                        IntegerText &= [integer]
+                        EPCodeText &= EPCode
                     Else
                         ' Add the comma
-                        IntegerText &= "," & [integer]
+                        EPCodeText &= "," & EPCode
                     End If
                 Else
                     ' it doesn't require the comma
-                    IntegerText = [integer]
+                    EPCodeText = EPCode
                 End If
             Next
-            txtStatus.Text = "Successfully Converted - " & CompatibilityTool.Package & " to - " & IntegerText
+            txtStatus.Text = "Successfully Converted - " & CompatibilityTool.Package & " to - " & EPCodeText
             Me.Update()
-            ConsoleLogger.LogMessage(New StackTrace(True), "Successfully Converted: " & CompatibilityTool.Package & " to: " & IntegerText, False)
+            ConsoleLogger.LogMessage(New StackTrace(True), "Successfully Converted: " & CompatibilityTool.Package & " to: " & EPCodeText, False)
             Threading.Thread.Sleep(100)
         Else
             ' On failure every code gets a leading comma, so two codes are logged as ",A,B".
-            Dim IntegerText As String = ""
-            For Each [integer] As String In CompatibilityTool.ConvertedEPCode
-                IntegerText &= "," & [integer]
+            Dim EPCodeText As String = ""
+            For Each EPCode As String In CompatibilityTool.ConvertedEPCode
+                EPCodeText &= "," & EPCode
             Next
             txtStatus.Text = "Failed To Convert - " & CompatibilityTool.Package
             Me.Update()
-            ConsoleLogger.LogMessage(New StackTrace(True), "Failed To Convert: " & CompatibilityTool.Package & " to: " & IntegerText, False)
+            ConsoleLogger.LogMessage(New StackTrace(True), "Failed To Convert: " & CompatibilityTool.Package & " to: " & EPCodeText, False)
             Threading.Thread.Sleep(100)
         End If
 
-        Return bool_Converted
+        Return Converted
     End Function
 
     Private Sub btnConvert_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnConvert.Click
@@ -331,17 +330,15 @@ Public Class Form1
                     Exit Sub
                 ElseIf txtArbitraryBitFlags.Text <> "" Then
                     ' Get the flag codes from the string
-                    Dim number As UInt64 = &H0UL
                     Try
                         ' Base 16 parsing turns "1F" into 31. Text that is not hex, or that needs
                         ' more than 64 bits, throws. The error is logged and the click ends before
                         ' any file is checked or converted.
-                        number = Convert.ToUInt64(txtArbitraryBitFlags.Text, 16)
+                        BitFlags = Convert.ToUInt64(txtArbitraryBitFlags.Text, 16)
                     Catch ex As Exception
                         ConsoleLogger.LogErrorMessage(ex, True, True, m_ApplicationPath, m_ApplicationLogPath, True)
                         Exit Sub
                     End Try
-                    BitFlags = number
                 End If
             End If
 
@@ -349,7 +346,7 @@ Public Class Form1
             ' Now we have multiple files to convert
 
             ' Determine what to do:
-            ' If Advanced Options are datablock stated, use the advanced option's bitflag as the override,
+            ' If Advanced Options are enabled, use the advanced option's bitflag as the override,
             ' Else if we have known EP's in the box, we should determine what code to send based on what we know
             ' Finally, send a file by file, or directory lookup based on the files in a path that end in .package
             ' Let's find out if we have a single file supplied
@@ -433,7 +430,7 @@ Public Class Form1
                     DoConversion(txtPackage.Text)
                 End If
 
-                ' Tell the user we are done converting locie files
+                ' Tell the user we are done converting the files
                 txtStatus.Text = "Done Converting."
                 Me.Update()
                 ConsoleLogger.LogMessage(New StackTrace(True), "Finished Converting: " & vbNewLine & txtPackage.Text, False)
@@ -451,12 +448,12 @@ Public Class Form1
                     charString = charString.Remove(charString.Length - 1, 1)
                 End If
                 Dim files() As String = charString.Split(";")
-                Dim window As String = ""
+                Dim ConvertedList As String = ""
                 Dim count As Integer = 0
                 For count = 0 To files.Length - 1
                     ' This collects every converted path, one per line, for the single log entry
                     ' written after the loop.
-                    window &= vbTab & files(count) & vbNewLine
+                    ConvertedList &= vbTab & files(count) & vbNewLine
 
                     ' Handle whether we are setting flags from above
                     ' or handling our brute force method to convert - if brute force, the method to code check packages will handle it
@@ -468,10 +465,10 @@ Public Class Form1
 
 
                 Next
-                ' Tell the user we are done converting locie files
+                ' Tell the user we are done converting the files
                 txtStatus.Text = "Done Converting."
                 Me.Update()
-                ConsoleLogger.LogMessage(New StackTrace(True), "Finished Converting: " & vbNewLine & window, False)
+                ConsoleLogger.LogMessage(New StackTrace(True), "Finished Converting: " & vbNewLine & ConvertedList, False)
                 Threading.Thread.Sleep(100)
                 FormUpdater.Enabled = False
             ElseIf HaveDirectory = True Then
@@ -479,20 +476,15 @@ Public Class Form1
                 ' Check the directory still exists
                 If System.IO.Directory.Exists(txtPackage.Text) Then
                     ' Do our directory exists code
-                    Dim di As New IO.DirectoryInfo(txtPackage.Text)
+                    Dim Folder As New IO.DirectoryInfo(txtPackage.Text)
                     ' The mask matches files in the chosen folder only, not in subfolders. An
                     ' empty folder converts nothing but still reports "Done Converting."
-                    Dim diar1 As IO.FileInfo() = di.GetFiles(Sims3PackageFileMasks)
-                    Dim dra As IO.FileInfo
-                    For Each dra In diar1
-                        Dim CanEPConvert As Boolean = False
-                        CanEPConvert = True
-                        If CanEPConvert = True Then
-                            If UseArbitraryBitFlags = True Then
-                                DoConversion(dra.FullName, BitFlags)
-                            Else
-                                DoConversion(dra.FullName)
-                            End If
+                    Dim PackageFiles As IO.FileInfo() = Folder.GetFiles(Sims3PackageFileMasks)
+                    For Each PackageFile As IO.FileInfo In PackageFiles
+                        If UseArbitraryBitFlags = True Then
+                            DoConversion(PackageFile.FullName, BitFlags)
+                        Else
+                            DoConversion(PackageFile.FullName)
                         End If
                     Next
                 Else
@@ -501,7 +493,7 @@ Public Class Form1
                     Exit Sub
                 End If
 
-                ' Tell the user we are done converting locie files
+                ' Tell the user we are done converting the files
                 txtStatus.Text = "Done Converting."
                 Me.Update()
                 ConsoleLogger.LogMessage(New StackTrace(True), "Finished Converting Directory: " & vbNewLine & txtPackage.Text, False)
@@ -537,8 +529,8 @@ Public Class Form1
 
     Private Sub btnLocatePackage_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnLocatePackage.Click
         Try
-            ' The dialog result is compared as an Integer. Only Cancel exits early.
-            Dim ChooserResult As Integer = PackageChooser.ShowDialog
+            ' Only Cancel exits early.
+            Dim ChooserResult As DialogResult = PackageChooser.ShowDialog
             If ChooserResult = DialogResult.Cancel Then
                 ' we will use this for when we need to do something here eventually.
                 Exit Sub
@@ -604,7 +596,7 @@ Public Class Form1
         Try
 
             ' Only Cancel leaves the text box unchanged. Any other result clears it first.
-            Dim ChooserResult As Integer = FolderChooser.ShowDialog
+            Dim ChooserResult As DialogResult = FolderChooser.ShowDialog
             If ChooserResult = DialogResult.Cancel Then
                 ' we will use this for when we need to do something here eventually.
                 Exit Sub
