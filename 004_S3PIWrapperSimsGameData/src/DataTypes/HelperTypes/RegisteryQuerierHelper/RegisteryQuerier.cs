@@ -25,7 +25,7 @@ namespace S3PIWrapper.SimsGameData.DataTypes.HelperTypes.RegisteryQuerierHelper
         //  -- Language: The Game Language Code Based on LCID located here: http://msdn.microsoft.com/en-us/goglobal/bb964664; Ex: 1033 = "English Language (US)"
         //	-- ProductCode: The GUID associtiated with the game installer.
 
-        private string GAME_UNINSTALL_PRODUCT_CODE = "";
+        private string m_GameUninstallProductCode = "";
         /// <summary>
         /// Holds the game name the constructors were given; it is compared against each uninstall
         /// entry's DisplayName after the trademark and registered signs are removed, and it also
@@ -268,8 +268,8 @@ namespace S3PIWrapper.SimsGameData.DataTypes.HelperTypes.RegisteryQuerierHelper
                 false);
 
             // Reset so that an empty value after the switch means nothing matched.
-            GAME_UNINSTALL_PRODUCT_CODE = "";
-            Boolean LoopFlag = false;
+            m_GameUninstallProductCode = "";
+            Boolean Found = false;
 
             #region GUID Method to Determine Path
 
@@ -307,8 +307,8 @@ namespace S3PIWrapper.SimsGameData.DataTypes.HelperTypes.RegisteryQuerierHelper
                                             // ProductCode with lower-case letters never matches.
                                             if(subkey.ToUpper() == ProductCode.ProductCode)
                                             {
-                                                GAME_UNINSTALL_PRODUCT_CODE = ProductCode.ProductCode;
-                                                LoopFlag = true;
+                                                m_GameUninstallProductCode = ProductCode.ProductCode;
+                                                Found = true;
                                                 
                                                 ConsoleLogger.LogMessage(
                                                         new StackTrace(true), 
@@ -321,14 +321,14 @@ namespace S3PIWrapper.SimsGameData.DataTypes.HelperTypes.RegisteryQuerierHelper
 
                                         // The inner break only leaves the code loop; this flag
                                         // stops the outer key loop as well.
-                                        if (LoopFlag)
+                                        if (Found)
                                         {
                                             break;
                                         } 
                                                                                                     
                                     }
 
-                                    if (!LoopFlag)
+                                    if (!Found)
                                     {
                                         //No Valid Product Codes Found: 
                                         ConsoleLogger.LogMessage(new StackTrace(true), 
@@ -362,8 +362,8 @@ namespace S3PIWrapper.SimsGameData.DataTypes.HelperTypes.RegisteryQuerierHelper
                                         {
                                             if (subkey.ToUpper() == ProductCode.ProductCode)
                                             {
-                                                GAME_UNINSTALL_PRODUCT_CODE = ProductCode.ProductCode;
-                                                LoopFlag = true;
+                                                m_GameUninstallProductCode = ProductCode.ProductCode;
+                                                Found = true;
                                                 
                                                 ConsoleLogger.LogMessage(
                                                     new StackTrace(true),  
@@ -373,14 +373,14 @@ namespace S3PIWrapper.SimsGameData.DataTypes.HelperTypes.RegisteryQuerierHelper
                                             }
                                         }
 
-                                        if (LoopFlag)
+                                        if (Found)
                                         {
                                             break;
                                         }
 
                                     }
 
-                                    if(!LoopFlag)
+                                    if(!Found)
                                     {
                                         //No Valid Product Codes Found: 
                                         ConsoleLogger.LogMessage(new StackTrace(true), 
@@ -395,7 +395,7 @@ namespace S3PIWrapper.SimsGameData.DataTypes.HelperTypes.RegisteryQuerierHelper
 
                                     //An error occured return and pass a N/A value for the game path.
                                     //Pass error code in result X to level above
-                                    GAME_UNINSTALL_PRODUCT_CODE = "";
+                                    m_GameUninstallProductCode = "";
                                     break;
                 }
             }
@@ -424,57 +424,54 @@ namespace S3PIWrapper.SimsGameData.DataTypes.HelperTypes.RegisteryQuerierHelper
                         foreach (String subkey in UninstallKeys32bit)
                         {
                             // Points to the sub directory to query the ProductCode.
-                            RegistryKey tmpKey = Registry.LocalMachine.OpenSubKey(
+                            RegistryKey UninstallEntryKey = Registry.LocalMachine.OpenSubKey(
                                 REGKEY_UNINSTALL_32BIT_SUBKEY + "\\" + subkey);
 
-                            // tmpKey can be null if the subkey disappears or cannot be opened.
+                            // UninstallEntryKey can be null if the subkey disappears or cannot be opened.
                             // GetValue on it is outside the try and would throw.
-                            ConsoleLogger.LogMessage(new StackTrace(true), "tmpKey: " + tmpKey, false);
+                            ConsoleLogger.LogMessage(new StackTrace(true), "tmpKey: " + UninstallEntryKey, false);
 
                             //Find the DisplayName in the sub directory.
-                            String GameName = (String)tmpKey.GetValue("DisplayName");
-                            tmpKey.Close();
+                            String DisplayName = (String)UninstallEntryKey.GetValue("DisplayName");
+                            UninstallEntryKey.Close();
 
-                            ConsoleLogger.LogMessage(new StackTrace(true), "tmpKey (DisplayName): " + GameName, false);
+                            ConsoleLogger.LogMessage(new StackTrace(true), "tmpKey (DisplayName): " + DisplayName, false);
                             // This is where we parse for the Sims2/Sims3/Sims2U name
 
                             try
                             {
-                                String trademark = "";
-                                String registered = "";
-
                                 //unicode characters `™` and `®`
-                                trademark = "\u2122";  
-                                registered = "\u00AE";
+                                String trademark = "\u2122";
+                                String registered = "\u00AE";
 
 
 
                                 //Removing registered and trademark characters to deal with version discrepencies in game names from install.
-                                if ((GameName.Replace(trademark, "").Replace(registered, "")) == m_GameName)
+                                if ((DisplayName.Replace(trademark, "").Replace(registered, "")) == m_GameName)
                                 {
-                                    //Found a Match GAME_UNINSTALL_PRODUCT_CODE holds the keyValue... DEBUG to Confirm Same Result
-                                    ConsoleLogger.LogMessage(new StackTrace(true), "Found: " + GameName, false);
+                                    //Found a Match m_GameUninstallProductCode holds the keyValue... DEBUG to Confirm Same Result
+                                    ConsoleLogger.LogMessage(new StackTrace(true), "Found: " + DisplayName, false);
                                     // The subkey name is the "{ABC}" product code. The braces
                                     // are kept here because the later path lookups append this
                                     // value to the same prefix.
-                                    GAME_UNINSTALL_PRODUCT_CODE = subkey;
+                                    m_GameUninstallProductCode = subkey;
 
                                     // Now we strip off the '{' '}' characters...AND add it to our list...
-                                    String tmp = GAME_UNINSTALL_PRODUCT_CODE.Replace("{","").Replace("}","");
+                                    String UnbracedCode = m_GameUninstallProductCode.Replace("{","").Replace("}","");
                                     // The found list stores the code without braces, unlike
-                                    // GAME_UNINSTALL_PRODUCT_CODE. Example: "{ABC}" is stored as
+                                    // m_GameUninstallProductCode. Example: "{ABC}" is stored as
                                     // "ABC".
-                                    m_FoundProductCodes.Add(new ProductGuidType(tmp));
+                                    m_FoundProductCodes.Add(new ProductGuidType(UnbracedCode));
 
 
 
                                     ConsoleLogger.LogMessage(new StackTrace(true), "GAME_UNINSTALL_PRODUCT_CODE: " +
-                                    GAME_UNINSTALL_PRODUCT_CODE, false);
-                                    LoopFlag = true;
+                                    m_GameUninstallProductCode, false);
+                                    Found = true;
                                 }
                                 else
                                 {
-                                    ConsoleLogger.LogMessage(new StackTrace(true), "Not Found: " + GameName, false);
+                                    ConsoleLogger.LogMessage(new StackTrace(true), "Not Found: " + DisplayName, false);
                                 }
                                 
                             }
@@ -482,14 +479,14 @@ namespace S3PIWrapper.SimsGameData.DataTypes.HelperTypes.RegisteryQuerierHelper
 
                             // The empty catch treats a null DisplayName (entries without one) as
                             // "no match" and moves on to the next key.
-                            if (LoopFlag)
+                            if (Found)
                             {
                                 break;
                             }
 
                         }
 
-                        if (!LoopFlag)
+                        if (!Found)
                         {
                             //An error occured return and pass a N/A value for the game path.
                             //Pass error code in result X to level above
@@ -510,63 +507,60 @@ namespace S3PIWrapper.SimsGameData.DataTypes.HelperTypes.RegisteryQuerierHelper
                         foreach (String subkey in UninstallKeys64bit)
                         {
                             // Points to the sub directory to query the ProductCode.
-                            RegistryKey tmpKey = Registry.LocalMachine.OpenSubKey(
+                            RegistryKey UninstallEntryKey = Registry.LocalMachine.OpenSubKey(
                                 REGKEY_UNINSTALL_64BIT_SUBKEY + "\\" + subkey);
 
-                            ConsoleLogger.LogMessage(new StackTrace(true), "tmpKey: " + tmpKey, false);
+                            ConsoleLogger.LogMessage(new StackTrace(true), "tmpKey: " + UninstallEntryKey, false);
 
                             //Find the DisplayName in the sub directory.
-                            String GameName = (String)tmpKey.GetValue("DisplayName");
-                            tmpKey.Close();
+                            String DisplayName = (String)UninstallEntryKey.GetValue("DisplayName");
+                            UninstallEntryKey.Close();
                             
-                            ConsoleLogger.LogMessage(new StackTrace(true), "tmpKey (DisplayName): " + GameName, false);
+                            ConsoleLogger.LogMessage(new StackTrace(true), "tmpKey (DisplayName): " + DisplayName, false);
 
                             // This is where we parse for the Sims2/Sims3/Sims2U name
 
                             try
                             {
-                                String trademark = "";
-                                String registered = "";
-
                                 //unicode characters `™` and `®`
-                                trademark = "\u2122";
-                                registered = "\u00AE";
+                                String trademark = "\u2122";
+                                String registered = "\u00AE";
 
 
 
                                 //Removing registered and trademark characters to deal with version discrepencies in game names from install.
-                                if ((GameName.Replace(trademark, "").Replace(registered, "")) == m_GameName)
+                                if ((DisplayName.Replace(trademark, "").Replace(registered, "")) == m_GameName)
                                 {
-                                    //Found a Match GAME_UNINSTALL_PRODUCT_CODE holds the keyValue... DEBUG to Confirm Same Result
-                                    ConsoleLogger.LogMessage(new StackTrace(true), "Found: " + GameName, false);
-                                    GAME_UNINSTALL_PRODUCT_CODE = subkey;
+                                    //Found a Match m_GameUninstallProductCode holds the keyValue... DEBUG to Confirm Same Result
+                                    ConsoleLogger.LogMessage(new StackTrace(true), "Found: " + DisplayName, false);
+                                    m_GameUninstallProductCode = subkey;
 
                                     // Now we strip off the '{' '}' characters...AND add it to our list...
-                                    String tmp = GAME_UNINSTALL_PRODUCT_CODE.Replace("{","").Replace("}","");
-                                    m_FoundProductCodes.Add(new ProductGuidType(tmp));
+                                    String UnbracedCode = m_GameUninstallProductCode.Replace("{","").Replace("}","");
+                                    m_FoundProductCodes.Add(new ProductGuidType(UnbracedCode));
 
 
                                     ConsoleLogger.LogMessage(new StackTrace(true), "GAME_UNINSTALL_PRODUCT_CODE: " +
-                                        GAME_UNINSTALL_PRODUCT_CODE, false);
+                                        m_GameUninstallProductCode, false);
 
-                                    LoopFlag = true;
+                                    Found = true;
                                 }
                                 else
                                 {
-                                    ConsoleLogger.LogMessage(new StackTrace(true), "Not Found: " + GameName, false);
+                                    ConsoleLogger.LogMessage(new StackTrace(true), "Not Found: " + DisplayName, false);
                                 }
 
                             }
                             catch{}
 
-                            if (LoopFlag)
+                            if (Found)
                             {
                                 break;
                             }
 
                         }
 
-                        if (!LoopFlag)
+                        if (!Found)
                         {
                             //An error occured return and pass a N/A value for the game path.
                             //Pass error code in result X to level above
@@ -578,7 +572,7 @@ namespace S3PIWrapper.SimsGameData.DataTypes.HelperTypes.RegisteryQuerierHelper
                     default:
                         //An error occured return and pass a N/A value for the game path.
                         //Pass error code in result X to level above
-                        GAME_UNINSTALL_PRODUCT_CODE = "";
+                        m_GameUninstallProductCode = "";
                         break;
                 }
 
@@ -588,7 +582,7 @@ namespace S3PIWrapper.SimsGameData.DataTypes.HelperTypes.RegisteryQuerierHelper
             
 
             //Should exit either from finding our game, or reaching the end of the key list...
-            if (GAME_UNINSTALL_PRODUCT_CODE != "")
+            if (m_GameUninstallProductCode != "")
             {
                 //ProductCode Must be valid if game path then found.
                 m_GamePath = GetGamePathFromRegistry();
@@ -642,9 +636,7 @@ namespace S3PIWrapper.SimsGameData.DataTypes.HelperTypes.RegisteryQuerierHelper
             #region Possible Error Input
             // Only the product code is appended here, so the braces kept on it must match the real
             // key name.
-            GameType tmpGameType = m_GameType;
-
-            switch (tmpGameType)
+            switch (m_GameType)
             {
                 case GameType.Sims2:
                     switch (GetOSProcessorArchitecture())
@@ -655,15 +647,15 @@ namespace S3PIWrapper.SimsGameData.DataTypes.HelperTypes.RegisteryQuerierHelper
                             // UninstallString: C:\Program Files (x86)\Electronic Arts\The Sims 2\EAUninstall.exe
 
                             return (Registry.GetValue(REGKEY_UNINSTALL_32BIT 
-                                + GAME_UNINSTALL_PRODUCT_CODE, REGKEY_INSTALLLOCATIONKEY_SIMS2, false) as string)
-                                ?.ToString().Replace("\\EAUninstall.exe", "");
+                                + m_GameUninstallProductCode, REGKEY_INSTALLLOCATIONKEY_SIMS2, false) as string)
+                                ?.Replace("\\EAUninstall.exe", "");
                             
                         case "x64":
                             // UninstallString: C:\Program Files (x86)\Electronic Arts\The Sims 2\EAUninstall.exe
 
                             return (Registry.GetValue(REGKEY_UNINSTALL_64BIT 
-                                + GAME_UNINSTALL_PRODUCT_CODE, REGKEY_INSTALLLOCATIONKEY_SIMS2, false) as string)
-                                ?.ToString().Replace("\\EAUninstall.exe", "");
+                                + m_GameUninstallProductCode, REGKEY_INSTALLLOCATIONKEY_SIMS2, false) as string)
+                                ?.Replace("\\EAUninstall.exe", "");
 
                         // Unreachable, because GetOSProcessorArchitecture maps every non-x86 value
                         // to "x64".
@@ -671,8 +663,8 @@ namespace S3PIWrapper.SimsGameData.DataTypes.HelperTypes.RegisteryQuerierHelper
                             // UninstallString: C:\Program Files (x86)\Electronic Arts\The Sims 2\EAUninstall.exe
                             
                             return (Registry.GetValue(REGKEY_UNINSTALL_64BIT 
-                                + GAME_UNINSTALL_PRODUCT_CODE, REGKEY_INSTALLLOCATIONKEY_SIMS2, false) as string)
-                                ?.ToString().Replace("\\EAUninstall.exe", "");
+                                + m_GameUninstallProductCode, REGKEY_INSTALLLOCATIONKEY_SIMS2, false) as string)
+                                ?.Replace("\\EAUninstall.exe", "");
                         
                         default:
                             //An error occured return and pass a N/A value for the game path.
@@ -688,13 +680,13 @@ namespace S3PIWrapper.SimsGameData.DataTypes.HelperTypes.RegisteryQuerierHelper
                             
                             // A missing InstallLocation yields null here, not "unknown", so the
                             // game still counts as installed.
-                            return Registry.GetValue(REGKEY_UNINSTALL_32BIT + GAME_UNINSTALL_PRODUCT_CODE, REGKEY_INSTALLLOCATIONKEY, false) as String;
+                            return Registry.GetValue(REGKEY_UNINSTALL_32BIT + m_GameUninstallProductCode, REGKEY_INSTALLLOCATIONKEY, false) as String;
                         case "x64":
 
-                            return Registry.GetValue(REGKEY_UNINSTALL_64BIT + GAME_UNINSTALL_PRODUCT_CODE, REGKEY_INSTALLLOCATIONKEY, false) as String;
+                            return Registry.GetValue(REGKEY_UNINSTALL_64BIT + m_GameUninstallProductCode, REGKEY_INSTALLLOCATIONKEY, false) as String;
                         case "AMD64":
                            
-                            return Registry.GetValue(REGKEY_UNINSTALL_64BIT + GAME_UNINSTALL_PRODUCT_CODE, REGKEY_INSTALLLOCATIONKEY, false) as String;
+                            return Registry.GetValue(REGKEY_UNINSTALL_64BIT + m_GameUninstallProductCode, REGKEY_INSTALLLOCATIONKEY, false) as String;
 
                         default:
                             //An error occured return and pass a N/A value for the game path.
@@ -797,9 +789,7 @@ namespace S3PIWrapper.SimsGameData.DataTypes.HelperTypes.RegisteryQuerierHelper
         private S3PIWrapper.ResourceDataParser.INSTALLER_LANG_ID GetGameLanguageCodeFromRegistry()
         {
             #region Possible Error Input
-            GameType tmpGameType = m_GameType;
-
-            switch (tmpGameType)
+            switch (m_GameType)
             {
                 case GameType.Sims2:
                     switch (GetOSProcessorArchitecture())
@@ -838,13 +828,13 @@ namespace S3PIWrapper.SimsGameData.DataTypes.HelperTypes.RegisteryQuerierHelper
                         case "x86":
                             // Convert.ToUInt16 throws OverflowException for a registry value above
                             // 65535 or below 0.
-                            return (S3PIWrapper.ResourceDataParser.INSTALLER_LANG_ID)Convert.ToUInt16(Registry.GetValue(REGKEY_UNINSTALL_32BIT + GAME_UNINSTALL_PRODUCT_CODE, REGKEY_LANGUAGEKEY, false));
+                            return (S3PIWrapper.ResourceDataParser.INSTALLER_LANG_ID)Convert.ToUInt16(Registry.GetValue(REGKEY_UNINSTALL_32BIT + m_GameUninstallProductCode, REGKEY_LANGUAGEKEY, false));
                         
                         case "x64":
-                            return (S3PIWrapper.ResourceDataParser.INSTALLER_LANG_ID)Convert.ToUInt16(Registry.GetValue(REGKEY_UNINSTALL_64BIT + GAME_UNINSTALL_PRODUCT_CODE, REGKEY_LANGUAGEKEY, false));
+                            return (S3PIWrapper.ResourceDataParser.INSTALLER_LANG_ID)Convert.ToUInt16(Registry.GetValue(REGKEY_UNINSTALL_64BIT + m_GameUninstallProductCode, REGKEY_LANGUAGEKEY, false));
                         
                         case "AMD64":
-                            return (S3PIWrapper.ResourceDataParser.INSTALLER_LANG_ID)Convert.ToUInt16(Registry.GetValue(REGKEY_UNINSTALL_64BIT + GAME_UNINSTALL_PRODUCT_CODE, REGKEY_LANGUAGEKEY, false));
+                            return (S3PIWrapper.ResourceDataParser.INSTALLER_LANG_ID)Convert.ToUInt16(Registry.GetValue(REGKEY_UNINSTALL_64BIT + m_GameUninstallProductCode, REGKEY_LANGUAGEKEY, false));
                         
                         default:
                             return S3PIWrapper.ResourceDataParser.INSTALLER_LANG_ID.ENG_US;
@@ -867,13 +857,13 @@ namespace S3PIWrapper.SimsGameData.DataTypes.HelperTypes.RegisteryQuerierHelper
         {
             //Obtaining the processor architecture SUPER API casting method: 
 
-            String tmpResult = (String)Registry.GetValue(REGKEY_ARCHITECTURE, REGKEY_ARCHITECTURE_KEY, "x86");
+            String Architecture = (String)Registry.GetValue(REGKEY_ARCHITECTURE, REGKEY_ARCHITECTURE_KEY, "x86");
 
-            ConsoleLogger.LogMessage(new StackTrace(true), "Found Architecture: " + tmpResult, false);
+            ConsoleLogger.LogMessage(new StackTrace(true), "Found Architecture: " + Architecture, false);
 
             //Returns x86 or AMD64. If it is not "x86" we must be on a x64 proc architecture.
 
-            if(tmpResult == "x86")
+            if(Architecture == "x86")
             {
                 return "x86";
             }
