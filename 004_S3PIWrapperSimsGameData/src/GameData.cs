@@ -50,8 +50,6 @@ namespace S3PIWrapper.SimsGameData
 
         private void Initialize()
         {
-            String tmpError = "";
-
             // These empty lists are replaced by the game's own list when that game is selected;
             // otherwise they stay empty.
             m_ListSims2Data = new List<GameDataType>();
@@ -63,8 +61,7 @@ namespace S3PIWrapper.SimsGameData
                 case GameType.none:
                     HaveSims2Game = false;
                     HaveSims3Game = false;
-                    tmpError = "The GameType: " + m_GameType + " is unsupported.";
-                    throw new NotSupportedException(tmpError);
+                    throw new NotSupportedException("The GameType: " + m_GameType + " is unsupported.");
 
                 case GameType.Sims2:
                     HaveSims2Game = true;
@@ -90,8 +87,7 @@ namespace S3PIWrapper.SimsGameData
                     break;
 
                 default:
-                    tmpError = "The GameType: " + m_GameType + " has not been implemented.";
-                    throw new NotImplementedException(tmpError);
+                    throw new NotImplementedException("The GameType: " + m_GameType + " has not been implemented.");
                 #endregion
             }
 
@@ -191,8 +187,7 @@ namespace S3PIWrapper.SimsGameData
                 case GameType.Sims3:
                     return m_Sims3GameData.Lookup(type, key);
                 default:
-                    string tmpError = "GameType: " + type + " is not supported for lookup.";
-                    throw new NotSupportedException(tmpError);
+                    throw new NotSupportedException("GameType: " + type + " is not supported for lookup.");
             }
         }
 
@@ -214,8 +209,7 @@ namespace S3PIWrapper.SimsGameData
                 case GameType.Sims3:
                     return m_Sims3GameData.Lookup(type, name);
                 default:
-                    string tmpError = "GameType: " + type + " is not supported for lookup.";
-                    throw new NotSupportedException(tmpError);
+                    throw new NotSupportedException("GameType: " + type + " is not supported for lookup.");
             }
         }
 

@@ -31,16 +31,16 @@ namespace S3PIWrapper.SimsGameData.Sims3
             m_GameListData = new List<GameDataType>();
             m_GameInfo = new GameDataInfoType();
 
-            List<ProductGuidType> tempProdGuid = new List<ProductGuidType>();
+            List<ProductGuidType> tempProdGuid;
 
             // Shared save folder under the user's Documents folder, exposed through GameInfo.
             m_GameInfo.GameDocumentsPath = new PathStringHelper.PathHelper(Environment.SpecialFolder.Personal, "\\Electronic Arts\\The Sims 3").Path;
 
-            GameDataType sims3 = new GameDataType();
+            GameDataType sims3;
 
             tempProdGuid = new List<ProductGuidType>();
             tempProdGuid.Add(new ProductGuidType("C05D8CDB-417D-4335-A38C-A0659EDFD6B8"));
-            sims3 = new GameDataType(GameType.Sims3, new KeyType(ExpansionKeyType.Sims2, (uint)0, "BASE"), "The Sims 3", new ReleaseDateHelper.ExpansionReleaseDate(new DateTime(2009, 6, 2)), tempProdGuid);
+            sims3 = new GameDataType(GameType.Sims3, new KeyType(ExpansionKeyType.Sims2, 0, "BASE"), "The Sims 3", new ReleaseDateHelper.ExpansionReleaseDate(new DateTime(2009, 6, 2)), tempProdGuid);
             // The package paths are built from GameMetrics.GamePath once the entry exists. They
             // are fixed strings from this point and do not follow a later change to the game path.
             sims3.CorePackages.Add(new CorePackageType(sims3.GameMetrics.GamePath + "\\Game\\Bin\\Gameplay.package"));
@@ -50,7 +50,7 @@ namespace S3PIWrapper.SimsGameData.Sims3
 
             tempProdGuid = new List<ProductGuidType>();
             tempProdGuid.Add(new ProductGuidType("BA26FFA5-6D47-47DB-BE56-34C357B5F8CC"));
-            sims3 = new GameDataType(GameType.Sims3, new KeyType(ExpansionKeyType.Sims2, (uint)1, "WA"), "The Sims 3 World Adventures", new ReleaseDateHelper.ExpansionReleaseDate(new DateTime(2009, 11, 17), new DateTime(2009, 11, 20)), tempProdGuid);
+            sims3 = new GameDataType(GameType.Sims3, new KeyType(ExpansionKeyType.Sims2, 1, "WA"), "The Sims 3 World Adventures", new ReleaseDateHelper.ExpansionReleaseDate(new DateTime(2009, 11, 17), new DateTime(2009, 11, 20)), tempProdGuid);
             sims3.CorePackages.Add(new CorePackageType(sims3.GameMetrics.GamePath + "\\Game\\Bin\\Gameplay.package"));
             sims3.CorePackages.Add(new CorePackageType(sims3.GameMetrics.GamePath + "\\Game\\Bin\\Scripts.package"));
             sims3.CorePackages.Add(new CorePackageType(sims3.GameMetrics.GamePath + "\\Game\\Bin\\simcore.package"));

@@ -34,8 +34,6 @@ namespace S3PIWrapper.SimsGameData.DataTypes.HelperTypes.KeyHelper
             m_uid = uid;
         }
 
-        public KeyType(ExpansionKeyType epType, uint epNum, string uid) : this(epType, (int)epNum, uid) { }
-
         private void Initialize()
         {
             m_epType = ExpansionKeyType.UnknownType;
