@@ -27,12 +27,12 @@ namespace S3PIWrapper.SimsGameData.DataTypes
         public CorePackageType(string FullPath)
         {
             m_PackageFullPath = FullPath;
-            FileInfo temp = new FileInfo(m_PackageFullPath);
-            m_PackageName = temp.Name;
+            FileInfo file = new FileInfo(m_PackageFullPath);
+            m_PackageName = file.Name;
             // Directory plus name rebuilds the full path in normalised form. For
             // "C:\G\Game\Bin\Scripts.package", the name is "Scripts.package" and the directory is
             // "C:\G\Game\Bin".
-            m_PackagePath = temp.DirectoryName + "\\" + m_PackageName;
+            m_PackagePath = file.DirectoryName + "\\" + m_PackageName;
         } 
         #endregion
 

@@ -4,7 +4,7 @@ namespace S3PIWrapper.SimsGameData.DataTypes.HelperTypes.KeyHelper
 {
     /// <summary>
     /// Parts of a pack key. Example: UniqueKey "EP6_A4" splits into TypeCode "EP", ReleaseNumber 6
-    /// and UniqueIdintifier/LookupCode "A4".
+    /// and UniqueIdentifier/LookupCode "A4".
     /// </summary>
     public interface IKeyData
     {
@@ -36,7 +36,7 @@ namespace S3PIWrapper.SimsGameData.DataTypes.HelperTypes.KeyHelper
         /// <summary>
         /// The unique identifier. Ex: A4
         /// </summary>
-        String UniqueIdintifier { get;  }
+        String UniqueIdentifier { get;  }
 
         /// <summary>
         /// Returns the value of the UniqueKey property: Uses Whitespace...Ex: EP6 A2

@@ -51,7 +51,7 @@ namespace S3PIWrapper.SimsGameData.DataTypes.HelperTypes.KeyHelper
         public ExpansionKeyType TypeValue { get { return m_epType; } }
         public string TypeCode { get { return m_epKey; } }
         public int ReleaseNumber { get { return m_epNum; } }
-        public string UniqueIdintifier { get { return m_uid; } }
+        public string UniqueIdentifier { get { return m_uid; } }
         #endregion
 
         /// <summary>
@@ -71,8 +71,8 @@ namespace S3PIWrapper.SimsGameData.DataTypes.HelperTypes.KeyHelper
                 // Any type value without its own case falls back to the "UN" prefix.
                 default: m_epKey = ExpansionKeys.Unknown; break;
             }
-            if (UniqueIdintifier != "")
-            { key = m_epKey + m_epNum + "_" + UniqueIdintifier; }
+            if (UniqueIdentifier != "")
+            { key = m_epKey + m_epNum + "_" + UniqueIdentifier; }
             else
             { key = m_epKey + m_epNum; }
             return key;

@@ -18,29 +18,29 @@ namespace S3PIWrapper.SimsGameData.DataTypes.HelperTypes.PathStringHelper
         /// <summary>
         /// The relative part is appended as given, with no check that the file or folder exists.
         /// </summary>
-        public PathHelper(System.Environment.SpecialFolder folder, string pathInfolder)
+        public PathHelper(System.Environment.SpecialFolder folder, string pathInFolder)
         {
             Initialize();
             // GetFolderPath returns an empty string when the folder is unavailable, which leaves a
             // path relative to the working directory.
             m_SpecialFolder = System.Environment.GetFolderPath(folder);
-            m_pathInFolder = pathInfolder;
+            m_pathInFolder = pathInFolder;
 
-            CreatPath();
+            CreatePath();
         }
 
         private void Initialize()
         {
             m_SpecialFolder = "";
             m_pathInFolder = "";
-            CreatPath();
+            CreatePath();
         }
         /// <summary>
         /// Joins the folder and relative part with exactly one backslash whether or not the
         /// relative part starts with one; an empty relative part gives an empty Path, not the
         /// folder alone.
         /// </summary>
-        private void CreatPath()
+        private void CreatePath()
         {
             string _Path = "";
             if ( m_pathInFolder != "")

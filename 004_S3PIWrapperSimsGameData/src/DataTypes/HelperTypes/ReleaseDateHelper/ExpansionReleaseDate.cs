@@ -64,25 +64,25 @@ namespace S3PIWrapper.SimsGameData.DataTypes.HelperTypes.ReleaseDateHelper
         /// </summary>
         public string ToString(string FormattingControlChars)
         {
-            List<string> reults = new List<string>();
+            List<string> results = new List<string>();
             if (HaveNorthAmerican)
                 if (FormattingControlChars != "")
-                    reults.Add("\n" + FormattingControlChars + "NA: " + NorthAmericanRelease.ToString("MM/dd/yyyy", CultureInfo.InvariantCulture));
+                    results.Add("\n" + FormattingControlChars + "NA: " + NorthAmericanRelease.ToString("MM/dd/yyyy", CultureInfo.InvariantCulture));
                 else
-                    reults.Add("\nNA: " + NorthAmericanRelease.ToString("MM/dd/yyyy", CultureInfo.InvariantCulture));
+                    results.Add("\nNA: " + NorthAmericanRelease.ToString("MM/dd/yyyy", CultureInfo.InvariantCulture));
             if (HaveEuropean)
                 if (FormattingControlChars != "")
-                    reults.Add("\n" + FormattingControlChars + "EU: " + EuropeanRelease.ToString("MM/dd/yyyy", CultureInfo.InvariantCulture));
+                    results.Add("\n" + FormattingControlChars + "EU: " + EuropeanRelease.ToString("MM/dd/yyyy", CultureInfo.InvariantCulture));
 
                 else
-                    reults.Add("\nEU: " + EuropeanRelease.ToString("MM/dd/yyyy", CultureInfo.InvariantCulture));
+                    results.Add("\nEU: " + EuropeanRelease.ToString("MM/dd/yyyy", CultureInfo.InvariantCulture));
 
             // When neither date is set the result is "Unspecified", not an empty string.
-            if (reults.Count > 0)
+            if (results.Count > 0)
             {
                 string result = "";
-                foreach (string packs in reults)
-                    result += packs;
+                foreach (string line in results)
+                    result += line;
                 return result;
             }
             else
@@ -94,23 +94,23 @@ namespace S3PIWrapper.SimsGameData.DataTypes.HelperTypes.ReleaseDateHelper
         public override string ToString()
         {
             string FormattingControlChars = "";
-            List<string> reults = new List<string>();
+            List<string> results = new List<string>();
             if (HaveNorthAmerican)
                 if (FormattingControlChars != "")
-                    reults.Add("\n" + FormattingControlChars + "NA: " + NorthAmericanRelease.ToString("MM/dd/yyyy", CultureInfo.InvariantCulture));
+                    results.Add("\n" + FormattingControlChars + "NA: " + NorthAmericanRelease.ToString("MM/dd/yyyy", CultureInfo.InvariantCulture));
                 else
-                    reults.Add("\nNA: " + NorthAmericanRelease.ToString("MM/dd/yyyy", CultureInfo.InvariantCulture));
+                    results.Add("\nNA: " + NorthAmericanRelease.ToString("MM/dd/yyyy", CultureInfo.InvariantCulture));
             if (HaveEuropean)
                 if (FormattingControlChars != "")
-                    reults.Add("\n" + FormattingControlChars + "EU: " + EuropeanRelease.ToString("MM/dd/yyyy", CultureInfo.InvariantCulture));
+                    results.Add("\n" + FormattingControlChars + "EU: " + EuropeanRelease.ToString("MM/dd/yyyy", CultureInfo.InvariantCulture));
                 else
-                    reults.Add("\nEU: " + EuropeanRelease.ToString("MM/dd/yyyy", CultureInfo.InvariantCulture));
+                    results.Add("\nEU: " + EuropeanRelease.ToString("MM/dd/yyyy", CultureInfo.InvariantCulture));
 
-            if (reults.Count > 0)
+            if (results.Count > 0)
             {
                 string result = "";
-                foreach (string packs in reults)
-                    result += packs;
+                foreach (string line in results)
+                    result += line;
                 return result;
             }
             else
