@@ -170,7 +170,7 @@ namespace CatalogResource
                 // in reading order.
                 switch (length.Value)
                 {
-                    case 0x01: { int rV; Byte[] b = ReturnValue; return System.Utility.HexEncoding.GetBytes(System.Utility.HexEncoding.ToString(b), out rV); }
+                    case 0x01: { return System.Utility.HexEncoding.GetBytes(System.Utility.HexEncoding.ToString(ReturnValue), out _); }
                     case 0x02: { UInt16 t = BitConverter.ToUInt16(ReturnValue, 0); Byte[] r = System.Utility.HexEncoding.GetBytes(t.ToString("X4"), out _); return r;}
                     case 0x04: { UInt32 t = BitConverter.ToUInt32(ReturnValue, 0); Byte[] r = System.Utility.HexEncoding.GetBytes(t.ToString("X8"), out _); return r;}
                     case 0x08: { UInt64 t = BitConverter.ToUInt64(ReturnValue, 0); Byte[] r = System.Utility.HexEncoding.GetBytes(t.ToString("X16"), out _); return r;}
@@ -441,8 +441,7 @@ namespace CatalogResource
                 {
                     // Offsets are counted from the end of the found OBJK index: skip 0x14 bytes to
                     // a count byte, then 0x18 bytes for each entry, then 9 more.
-                    uint opb = result + 0x04;
-                    Index = opb;
+                    Index = result + 0x04;
                     Index += 0x14;
 
                     Byte[] p = ReadData(Index, 0x01);

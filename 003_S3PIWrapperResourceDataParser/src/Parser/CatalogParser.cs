@@ -76,7 +76,7 @@ namespace S3PIWrapper.ResourceDataParser.Parser
         /// </summary>
         private STBL_LANG_ID ConvertInstallerLangIDToGameLanguageID(UInt16 _INSTALLER_LANG_ID)
         {
-            string wow = "";
+            string installerLanguageName = "";
             byte convertedLangID = 0;
 
             // Finds the installer enum name for the numeric code. If no value matches, the name
@@ -85,17 +85,17 @@ namespace S3PIWrapper.ResourceDataParser.Parser
             {
                 if ((ushort)enumMember == _INSTALLER_LANG_ID)
                 {
-                    wow = Enum.GetName(typeof(INSTALLER_LANG_ID), (ushort)enumMember);
+                    installerLanguageName = Enum.GetName(typeof(INSTALLER_LANG_ID), (ushort)enumMember);
                 }
             }
 
             foreach (string gamelanguageid in Enum.GetNames(typeof(STBL_LANG_ID)))
             {
-                if (gamelanguageid == wow)
+                if (gamelanguageid == installerLanguageName)
                 {
                     foreach (byte member in Enum.GetValues(typeof(STBL_LANG_ID)))
                     {
-                        if (Enum.GetName(typeof(STBL_LANG_ID), member) == wow.ToString())
+                        if (Enum.GetName(typeof(STBL_LANG_ID), member) == installerLanguageName)
                         {
                             convertedLangID = member;
                         }

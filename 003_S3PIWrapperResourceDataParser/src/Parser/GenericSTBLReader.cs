@@ -89,18 +89,18 @@ namespace S3PIWrapper.ResourceDataParser.Parser
                 {
                     _GENERIC_STBL_DATA = new _GENERIC_STBL_DATA_TYPE();
                     _GENERIC_STBL_DATA.GUID = reader.ReadUInt64(); //Key
-                    uint tmp = reader.ReadUInt32();//Length
+                    uint ENTRY_CHAR_COUNT = reader.ReadUInt32();//Length
                     // The length counts UTF-16 characters, so twice as many bytes are read and
                     // decoded as UTF-16.
-                    uint STBL_ENTRY_LENGTH = (tmp) * 2; //The amount of bytes you will read: two per UTF-16 character, i.e. "this" = 4 characters, 8 bytes.
+                    uint STBL_ENTRY_LENGTH = ENTRY_CHAR_COUNT * 2; //The amount of bytes you will read: two per UTF-16 character, i.e. "this" = 4 characters, 8 bytes.
 
-                    char[] HEXSTRING = new char[STBL_ENTRY_LENGTH];
-                    HEXSTRING = System.Text.Encoding.Unicode.GetChars(reader.ReadBytes(HEXSTRING.Length));
+                    char[] ENTRY_CHARS = new char[STBL_ENTRY_LENGTH];
+                    ENTRY_CHARS = System.Text.Encoding.Unicode.GetChars(reader.ReadBytes(ENTRY_CHARS.Length));
 
-                    string TmpString = new string(HEXSTRING);
-                    TmpString = TmpString.Replace("\0", ""); //This determines the correct length of the string -> masively crucial ;)
+                    string EntryText = new string(ENTRY_CHARS);
+                    EntryText = EntryText.Replace("\0", ""); //This determines the correct length of the string -> masively crucial ;)
 
-                    _GENERIC_STBL_DATA.TEXT = TmpString;
+                    _GENERIC_STBL_DATA.TEXT = EntryText;
 
                     _STBL_DATA.Add(_GENERIC_STBL_DATA);
                 }

@@ -77,25 +77,25 @@ namespace S3PIWrapper.ResourceDataParser.Parser
 
             for (i = 0; _SceneGraph.InternalChunks != null && i < _SceneGraph.InternalChunks.Count; i++)
             {
-                String Temp = "";
+                String ChunkText = "";
                 // Type and group are printed as 8 hex digits, and the instance as 16.
-                Temp = Temp + "Internal Chunk: " + "Offset: 0x" + (_SceneGraph.InternalChunks[i].ChunkOffset).ToString("X8") + "\n";
-                Temp = Temp + "StreamOffset: 0x" + _SceneGraph.InternalChunks[i].Offset.ToString("X8") + "\n";
-                Temp = Temp + " Size: 0x" + _SceneGraph.InternalChunks[i].ChunkSize.ToString("X8") + "\n";
-                Temp = Temp + " Type: 0x" + _SceneGraph.InternalChunks[i].TID.ToString("X8") + "\n";
-                Temp = Temp + " Group: 0x" + _SceneGraph.InternalChunks[i].GID.ToString("X8") + "\n";
-                Temp = Temp + " Instance: 0x" + _SceneGraph.InternalChunks[i].I64.ToString("X16");
+                ChunkText = ChunkText + "Internal Chunk: " + "Offset: 0x" + (_SceneGraph.InternalChunks[i].ChunkOffset).ToString("X8") + "\n";
+                ChunkText = ChunkText + "StreamOffset: 0x" + _SceneGraph.InternalChunks[i].Offset.ToString("X8") + "\n";
+                ChunkText = ChunkText + " Size: 0x" + _SceneGraph.InternalChunks[i].ChunkSize.ToString("X8") + "\n";
+                ChunkText = ChunkText + " Type: 0x" + _SceneGraph.InternalChunks[i].TID.ToString("X8") + "\n";
+                ChunkText = ChunkText + " Group: 0x" + _SceneGraph.InternalChunks[i].GID.ToString("X8") + "\n";
+                ChunkText = ChunkText + " Instance: 0x" + _SceneGraph.InternalChunks[i].I64.ToString("X16");
 
             }
 
 
             for (i = 0; _SceneGraph.ExternalResources != null && i < _SceneGraph.ExternalResources.Count; i++)
             {
-                String Temp = "";
-                Temp = Temp + "External Resource: " + "StreamOffset: 0x" + _SceneGraph.ExternalResources[i].Offset.ToString("X8") + "\n";
-                Temp = Temp + "Type: 0x" + _SceneGraph.ExternalResources[i].TID.ToString("X8") + "\n";
-                Temp = Temp + " Group: 0x" + _SceneGraph.ExternalResources[i].GID.ToString("X8") + "\n";
-                Temp = Temp + " Intance: 0x" + _SceneGraph.ExternalResources[i].I64.ToString("X16");
+                String ResourceText = "";
+                ResourceText = ResourceText + "External Resource: " + "StreamOffset: 0x" + _SceneGraph.ExternalResources[i].Offset.ToString("X8") + "\n";
+                ResourceText = ResourceText + "Type: 0x" + _SceneGraph.ExternalResources[i].TID.ToString("X8") + "\n";
+                ResourceText = ResourceText + " Group: 0x" + _SceneGraph.ExternalResources[i].GID.ToString("X8") + "\n";
+                ResourceText = ResourceText + " Intance: 0x" + _SceneGraph.ExternalResources[i].I64.ToString("X16");
             }
         }
     }
@@ -152,14 +152,12 @@ namespace S3PIWrapper.ResourceDataParser.Parser
         {
             get
             {
-                string tmp = null;
+                string _xLANGUAGESTRING_SMALL = null;
                 foreach (byte _XVARIABLE in Enum.GetValues(typeof(STBL_LANG_ID)))
                 {
                     if (Enum.GetName(typeof(STBL_LANG_ID), _XVARIABLE) == this.LANG_ID.ToString())
-                        tmp = Enum.GetName(typeof(STBL_LANG_ID), _XVARIABLE).ToString();
+                        _xLANGUAGESTRING_SMALL = Enum.GetName(typeof(STBL_LANG_ID), _XVARIABLE);
                 }
-
-                string _xLANGUAGESTRING_SMALL = tmp;
 
                 // Enum names must have at least three characters, or these index reads throw.
                 char _xFIRSTCHARACTER = _xLANGUAGESTRING_SMALL.ToCharArray()[0];
