@@ -47,8 +47,7 @@ namespace S3PIWrapper.EPCompatibilityTool
             // list.
             if (Contains(key))
             {
-                string message = "The specified key already exists";
-                throw new Exception(message);
+                throw new Exception("The specified key already exists");
             }
 
             EPOverridableTypes.Add(key);
@@ -65,8 +64,7 @@ namespace S3PIWrapper.EPCompatibilityTool
             }
             else
             {
-                string message = "The specified key does not exist";
-                throw new Exception(message);
+                throw new Exception("The specified key does not exist");
             }
         }
 

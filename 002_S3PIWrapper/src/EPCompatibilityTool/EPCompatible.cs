@@ -89,7 +89,7 @@ namespace S3PIWrapper.EPCompatibilityTool
         }
         #endregion
 
-        #region Initlize Variables
+        #region Initialize Variables
         //defaults
         //initial values
         string EPCodeSet = "";
@@ -132,19 +132,19 @@ namespace S3PIWrapper.EPCompatibilityTool
         /// values are ORed into EPFlag. Names that match nothing are silently ignored, which leaves
         /// EPFlag at 0.
         /// </summary>
-        public EPCompatible(List<string> EPFlag)
+        public EPCompatible(List<string> EPCodes)
         {
             initialize();// Sets defaults
 
-            ConvertedEPCode = EPFlag;
+            ConvertedEPCode = EPCodes;
 
             // The enum values are iterated as byte, so EPFlags values must fit into a byte.
             foreach (byte EPBitFlag in Enum.GetValues(typeof(s3pi.Interfaces.EPFlags)))
             {
                 string EPFlagString = Enum.GetName(typeof(s3pi.Interfaces.EPFlags), EPBitFlag);
-                if (EPFlag.Contains(EPFlagString))
+                if (EPCodes.Contains(EPFlagString))
                 {
-                    this.EPFlag = TurnBitOn(this.EPFlag, EPBitFlag);
+                    EPFlag = TurnBitOn(EPFlag, EPBitFlag);
                     // EPCodeSet starts as "EP0" from initialize, so picking two flags gives
                     // "EP0,A,B". It only feeds the log text.
                     EPCodeSet = EPCodeSet + "," + EPFlagString;
@@ -152,7 +152,7 @@ namespace S3PIWrapper.EPCompatibilityTool
             }
         }
 
-        //Consturctor needed to facilitate more than 16 Bit Flags.  This constructor will override any other configuration
+        //Constructor needed to facilitate more than 16 Bit Flags.  This constructor will override any other configuration
         public EPCompatible(ulong? ArbitraryBitFlags)
         {
             initialize();// Sets defaults
@@ -162,17 +162,16 @@ namespace S3PIWrapper.EPCompatibilityTool
             {
                 HaveArbitraryBitFlags = true;
                 BitFlags = ArbitraryBitFlags;
-                List<String> ConvertedEPCode = new List<string>();
                 // ConvertedEPCode becomes a single hex string. Example: 0x1F0 gives "0x1F0".
-                ConvertedEPCode.Add("0x" + Convert.ToUInt64(BitFlags).ToString("X"));
-                this.ConvertedEPCode = ConvertedEPCode;
+                ConvertedEPCode = new List<string>();
+                ConvertedEPCode.Add("0x" + BitFlags.Value.ToString("X"));
             }
         }
 
         private void initialize()
         {
             //default values
-            EPFlag = (int)0;//Default
+            EPFlag = 0;//Default
             EPCodeSet = "EP0";
 
             ConvertedEPCode = new List<string>();
