@@ -188,27 +188,26 @@ namespace S3PIWrapper
 
             /// <summary>
             /// This swaps the high and low 16-bit halves. Example: 0x12345678 becomes 0x56781234.
-            /// The names LSBrev and MSBrev are swapped relative to what they hold.
             /// </summary>
             public static UInt32 Hash32BitTranspose(UInt32 hash)
             {
                 String hashValue = hash.ToString("X8");
 
-                String LSBrev = "";
-                String MSBrev = "";
+                String HighHalf = "";
+                String LowHalf = "";
 
                 int i = 0;
 
                 for (i = 0; i < 4; i++)
                 {
-                    LSBrev += hashValue[i].ToString();
+                    HighHalf += hashValue[i].ToString();
                 }
                 for (i = 4; i < 8; i++)
                 {
-                    MSBrev += hashValue[i].ToString();
+                    LowHalf += hashValue[i].ToString();
                 }
 
-                String newhashstr = MSBrev + LSBrev;
+                String newhashstr = LowHalf + HighHalf;
 
                 UInt32 newhashint = Convert.ToUInt32("0x" + newhashstr, 16);
 
@@ -223,21 +222,21 @@ namespace S3PIWrapper
             {
                 String hashValue = hash.ToString("X16");
 
-                String LSBrev = "";
-                String MSBrev = "";
+                String HighHalf = "";
+                String LowHalf = "";
 
                 int i = 0;
 
                 for (i = 0; i < 8; i++)
                 {
-                    LSBrev += hashValue[i].ToString();
+                    HighHalf += hashValue[i].ToString();
                 }
                 for (i = 8; i < 16; i++)
                 {
-                    MSBrev += hashValue[i].ToString();
+                    LowHalf += hashValue[i].ToString();
                 }
 
-                String newhashstr = MSBrev + LSBrev;
+                String newhashstr = LowHalf + HighHalf;
 
                 UInt64 newhashint = Convert.ToUInt64("0x" + newhashstr, 16);
 

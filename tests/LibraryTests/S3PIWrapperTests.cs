@@ -50,7 +50,7 @@ namespace LibraryTests
             string file = Path.Combine(Fixtures.NewFolder(), "clone.package");
             using (Cloner cloner = new Cloner(file))
             {
-                Cloner.ResourceViewer viewer = new Cloner.ResourceViewer { ResType = OBJD, ResInstance = 0x44, ResUknown2 = 1, ResStream = new MemoryStream(new byte[] { 5, 6 }), ResName = "Clone" };
+                Cloner.ResourceViewer viewer = new Cloner.ResourceViewer { ResType = OBJD, ResInstance = 0x44, ResUnknown2 = 1, ResStream = new MemoryStream(new byte[] { 5, 6 }), ResName = "Clone" };
                 cloner.AddResource(ref viewer);
                 Assert.True(viewer.ResourceAdded);
             }

@@ -565,9 +565,6 @@ namespace S3PIWrapper.Catalog
 
         PackageName_Index = Package_Names.IndexOf(PackageName.ToLower());
 
-        // The result of this call is discarded; only the first match from IndexOf above is used.
-        Package_Names.LastIndexOf(PackageName.ToLower());
-
         // Assumes DataCache holds one entry per resource, in package order, starting at the
         // package's first entry. If the package name is not found, IndexOf gives -1 and this
         // points at the entry before ResIndex.
@@ -591,7 +588,7 @@ namespace S3PIWrapper.Catalog
 
         // IndexOf_STBL_GUID returns the offset just past the 8-byte GUID, so the 4 bytes here are
         // the string's character count, read little-endian by BitConverter.
-        if (Convert.ToUInt32(nameOffset) != UInt32.MaxValue && (ulong)nameOffset + 4 <= (ulong)buffer.Length)
+        if (nameOffset != UInt32.MaxValue && (ulong)nameOffset + 4 <= (ulong)buffer.Length)
         {
           UInt32 nameStartingIndex = nameOffset + 4;
           byte[] byteOfStringSize = new byte[4];
@@ -618,7 +615,7 @@ namespace S3PIWrapper.Catalog
             letterOfString[i] = (char)buffer[nameStartingIndex + i];
           }
 
-          myCatalogName = new string(letterOfString).Replace("\0", ""); ;
+          myCatalogName = new string(letterOfString).Replace("\0", "");
 
           // An empty string-table name falls back to the resource name, which may itself be
           // "none".
@@ -666,14 +663,14 @@ namespace S3PIWrapper.Catalog
             letterOfString[i] = (char)buffer[descrStartingIndex + i];
           }
 
-          myCatalogDescr = new string(letterOfString).Replace("\0", ""); ;
+          myCatalogDescr = new string(letterOfString).Replace("\0", "");
         }
         else
         {
           myCatalogDescr = "none";
         }
 
-        CatalogNameDescription_ReturnType henk = new CatalogNameDescription_ReturnType();
+        CatalogNameDescription_ReturnType NameDescription = new CatalogNameDescription_ReturnType();
 
         string cleanName = "";
         string cleanDescr = "";
@@ -685,11 +682,11 @@ namespace S3PIWrapper.Catalog
         cleanDescr = Regex.Replace(myCatalogDescr, @"[^\x20-\x7e]", "");
         cleanRes = Regex.Replace(MyResourceName, @"[^\x20-\x7e]", "");
 
-        henk.name = cleanName;
-        henk.descr = cleanDescr;
-        henk.resname = cleanRes;
+        NameDescription.name = cleanName;
+        NameDescription.descr = cleanDescr;
+        NameDescription.resname = cleanRes;
 
-        return henk;
+        return NameDescription;
       }
       catch (Exception ex)
       {

@@ -118,7 +118,7 @@ namespace S3PIWrapper.Resource
             ResourceEntryIndex.ResourceCompressed = Internal_Shared_Data.resourceList[ResourceEntryIndex.ResourceIndex].Compressed;
             ResourceEntryIndex.ResourceUnknown2 = Internal_Shared_Data.resourceList[ResourceEntryIndex.ResourceIndex].Unknown2;
             GetResourceName(ref ResourceEntryIndex);
-            UpdateExtaPackageInfo(ref ResourceEntryIndex);
+            UpdateExtraPackageInfo(ref ResourceEntryIndex);
             GetResourceStream(ref ResourceEntryIndex);
         }
         /// <summary>
@@ -129,7 +129,7 @@ namespace S3PIWrapper.Resource
             List<S3PIWrapper.Public_Shared_Data.ResourceEntryType> ResList = new List<Public_Shared_Data.ResourceEntryType>();
             for (Int32 ResIndex = 0; ResIndex < Internal_Shared_Data.resourceList.Count; ResIndex++)
             {
-                Public_Shared_Data.ResourceEntryType ResEntryIndex = new Public_Shared_Data.ResourceEntryType(); ;
+                Public_Shared_Data.ResourceEntryType ResEntryIndex = new Public_Shared_Data.ResourceEntryType();
                 ResEntryIndex.ResourceIndex = ResIndex;
                 ResEntryIndex.ResourceType = Internal_Shared_Data.resourceList[ResEntryIndex.ResourceIndex].ResourceType;
                 ResEntryIndex.ResourceGroup = Internal_Shared_Data.resourceList[ResEntryIndex.ResourceIndex].ResourceGroup;
@@ -137,7 +137,7 @@ namespace S3PIWrapper.Resource
                 ResEntryIndex.ResourceCompressed = Internal_Shared_Data.resourceList[ResEntryIndex.ResourceIndex].Compressed;
                 ResEntryIndex.ResourceUnknown2 = Internal_Shared_Data.resourceList[ResEntryIndex.ResourceIndex].Unknown2;
                 GetResourceStream(ref ResEntryIndex);
-                UpdateExtaPackageInfo(ref ResEntryIndex);
+                UpdateExtraPackageInfo(ref ResEntryIndex);
                 GetResourceName(ref ResEntryIndex);
                 ResList.Add(ResEntryIndex);
             }
@@ -148,20 +148,20 @@ namespace S3PIWrapper.Resource
             IPackage pkg = Internal_Shared_Data.CurrentPackage;
             // Only the first entry of the name-map type is used; any further name maps in the
             // package are ignored.
-            IResourceIndexEntry ee = pkg.Find(new string[] { "ResourceType" }, new TypedValue[] { new TypedValue(typeof(uint), (uint)0x0166038C) });
-            if (ee == null)
+            IResourceIndexEntry nameMapEntry = pkg.Find(new string[] { "ResourceType" }, new TypedValue[] { new TypedValue(typeof(uint), (uint)0x0166038C) });
+            if (nameMapEntry == null)
             {
                 // When the package has no name map, an empty one is added at group 0 and instance
                 // 0.
-                AResource.TGIBlock block = new AResource.TGIBlock(0, null, (uint)0x0166038C, (uint)0x0, 0);
-                ee = Internal_Shared_Data.CurrentPackage.AddResource(block, null, false);
+                AResource.TGIBlock block = new AResource.TGIBlock(0, null, 0x0166038C, 0x0, 0);
+                nameMapEntry = Internal_Shared_Data.CurrentPackage.AddResource(block, null, false);
             }
-            if (ee == null) return;
-            IDictionary<ulong, string> names = WrapperDealer.GetResource(0, Internal_Shared_Data.CurrentPackage, ee, false) as IDictionary<ulong, string>;
+            if (nameMapEntry == null) return;
+            IDictionary<ulong, string> names = WrapperDealer.GetResource(0, Internal_Shared_Data.CurrentPackage, nameMapEntry, false) as IDictionary<ulong, string>;
             if (names == null) return;
             // Writes the map back into the package, which stores a name map that was only just
             // created.
-            Internal_Shared_Data.CurrentPackage.ReplaceResource(ee, (IResource)names);
+            Internal_Shared_Data.CurrentPackage.ReplaceResource(nameMapEntry, (IResource)names);
         }
         /// <summary>
         /// May add an empty name map to the package as a side effect when none exists.
@@ -169,14 +169,14 @@ namespace S3PIWrapper.Resource
         public void GetResourceName(ref S3PIWrapper.Public_Shared_Data.ResourceEntryType ResourceEntryIndex)
         {
             IPackage pkg = Internal_Shared_Data.CurrentPackage;
-            IResourceIndexEntry ee = pkg.Find(new string[] { "ResourceType" }, new TypedValue[] { new TypedValue(typeof(uint), (uint)0x0166038C) });
-            if (ee == null)
+            IResourceIndexEntry nameMapEntry = pkg.Find(new string[] { "ResourceType" }, new TypedValue[] { new TypedValue(typeof(uint), (uint)0x0166038C) });
+            if (nameMapEntry == null)
             {
-                AResource.TGIBlock block = new AResource.TGIBlock(0, null, (uint)0x0166038C, (uint)0x0, 0);
-                ee = Internal_Shared_Data.CurrentPackage.AddResource(block, null, false);
+                AResource.TGIBlock block = new AResource.TGIBlock(0, null, 0x0166038C, 0x0, 0);
+                nameMapEntry = Internal_Shared_Data.CurrentPackage.AddResource(block, null, false);
             }
-            if (ee == null) return;
-            IDictionary<ulong, string> names = WrapperDealer.GetResource(0, Internal_Shared_Data.CurrentPackage, ee, false) as IDictionary<ulong, string>;
+            if (nameMapEntry == null) return;
+            IDictionary<ulong, string> names = WrapperDealer.GetResource(0, Internal_Shared_Data.CurrentPackage, nameMapEntry, false) as IDictionary<ulong, string>;
             if (names == null) return;
             // An instance with no mapped name gets an empty string rather than null.
             ResourceEntryIndex.ResourceName = (names.ContainsKey(ResourceEntryIndex.ResourceInstance)) ? names[ResourceEntryIndex.ResourceInstance] : "";
@@ -184,14 +184,14 @@ namespace S3PIWrapper.Resource
         public void SetResourceName(ref S3PIWrapper.Public_Shared_Data.ResourceEntryType ResourceEntryIndex)
         {
             IPackage pkg = Internal_Shared_Data.CurrentPackage;
-            IResourceIndexEntry ee = pkg.Find(new string[] { "ResourceType" }, new TypedValue[] { new TypedValue(typeof(uint), (uint)0x0166038C) });
-            if (ee == null)
+            IResourceIndexEntry nameMapEntry = pkg.Find(new string[] { "ResourceType" }, new TypedValue[] { new TypedValue(typeof(uint), (uint)0x0166038C) });
+            if (nameMapEntry == null)
             {
-                AResource.TGIBlock block = new AResource.TGIBlock(0, null, (uint)0x0166038C, (uint)0x0, 0);
-                ee = Internal_Shared_Data.CurrentPackage.AddResource(block, null, false);
+                AResource.TGIBlock block = new AResource.TGIBlock(0, null, 0x0166038C, 0x0, 0);
+                nameMapEntry = Internal_Shared_Data.CurrentPackage.AddResource(block, null, false);
             }
-            if (ee == null) return;
-            IDictionary<ulong, string> names = WrapperDealer.GetResource(0, Internal_Shared_Data.CurrentPackage, ee, false) as IDictionary<ulong, string>;
+            if (nameMapEntry == null) return;
+            IDictionary<ulong, string> names = WrapperDealer.GetResource(0, Internal_Shared_Data.CurrentPackage, nameMapEntry, false) as IDictionary<ulong, string>;
             if (names == null) return;
             // Dictionary.Add throws on a duplicate key, so an existing name is overwritten
             // instead.
@@ -204,9 +204,9 @@ namespace S3PIWrapper.Resource
                 names.Add(ResourceEntryIndex.ResourceInstance, ResourceEntryIndex.ResourceName);
             }
             // Stores the edited map back in the package entry.
-            Internal_Shared_Data.CurrentPackage.ReplaceResource(ee, (IResource)names);
+            Internal_Shared_Data.CurrentPackage.ReplaceResource(nameMapEntry, (IResource)names);
         }
-        public void UpdateExtaPackageInfo(ref S3PIWrapper.Public_Shared_Data.ResourceEntryType ResourceEntryIndex)
+        public void UpdateExtraPackageInfo(ref S3PIWrapper.Public_Shared_Data.ResourceEntryType ResourceEntryIndex)
         {
             ResourceEntryIndex.Chunkoffset = Internal_Shared_Data.resourceList[ResourceEntryIndex.ResourceIndex].Chunkoffset;
             ResourceEntryIndex.Memsize = Internal_Shared_Data.resourceList[ResourceEntryIndex.ResourceIndex].Memsize;
@@ -222,7 +222,7 @@ namespace S3PIWrapper.Resource
                 // entry.
                 Application.DoEvents();
                 IResourceIndexEntry RIE = Internal_Shared_Data.resourceList[ResIndex];
-                Public_Shared_Data.ResourceEntryType ResEntryIndex = new Public_Shared_Data.ResourceEntryType(); ;
+                Public_Shared_Data.ResourceEntryType ResEntryIndex = new Public_Shared_Data.ResourceEntryType();
                 ResEntryIndex.ResourceType = RIE.ResourceType;
                 ResEntryIndex.ResourceGroup = RIE.ResourceGroup;
                 ResEntryIndex.ResourceCompressed = RIE.Compressed;
@@ -477,7 +477,7 @@ namespace S3PIWrapper.ObjectCloner
             public UInt32 ResGroup;
             public UInt64 ResInstance;
             public UInt16 ResCompressed;
-            public UInt16 ResUknown2;
+            public UInt16 ResUnknown2;
             public MemoryStream ResStream;
             public String ResName;
             public Boolean ResourceAdded;
@@ -571,7 +571,7 @@ namespace S3PIWrapper.ObjectCloner
                         IResourceKey result = new AResource.TGIBlock(0, null, LocalResourceViewer.ResType, LocalResourceViewer.ResGroup, LocalResourceViewer.ResInstance);
                         riResult = CurrentPackage.AddResource(result, LocalResourceViewer.ResStream, true);
                         riResult.Compressed = LocalResourceViewer.ResCompressed;
-                        riResult.Unknown2 = LocalResourceViewer.ResUknown2;
+                        riResult.Unknown2 = LocalResourceViewer.ResUnknown2;
                         // The entry's name is written to the name map under its instance,
                         // overwriting any earlier name.
                         UpdateNameMap(ref LocalResourceViewer);
@@ -606,14 +606,14 @@ namespace S3PIWrapper.ObjectCloner
         public void UpdateNameMap(ref ResourceViewer LocalResourceViewer)
         {
             IPackage pkg = CurrentPackage;
-            IResourceIndexEntry ee = pkg.Find(new string[] { "ResourceType" }, new TypedValue[] { new TypedValue(typeof(uint), (uint)0x0166038C) });
-            if (ee == null)
+            IResourceIndexEntry nameMapEntry = pkg.Find(new string[] { "ResourceType" }, new TypedValue[] { new TypedValue(typeof(uint), (uint)0x0166038C) });
+            if (nameMapEntry == null)
             {
-                AResource.TGIBlock block = new AResource.TGIBlock(0, null, (uint)0x0166038C, (uint)0x0, 0);
-                ee = CurrentPackage.AddResource(block, null, false);
+                AResource.TGIBlock block = new AResource.TGIBlock(0, null, 0x0166038C, 0x0, 0);
+                nameMapEntry = CurrentPackage.AddResource(block, null, false);
             }
-            if (ee == null) return;
-            IDictionary<ulong, string> names = WrapperDealer.GetResource(0, CurrentPackage, ee, false) as IDictionary<ulong, string>;
+            if (nameMapEntry == null) return;
+            IDictionary<ulong, string> names = WrapperDealer.GetResource(0, CurrentPackage, nameMapEntry, false) as IDictionary<ulong, string>;
             if (names == null) return;
             if (names.ContainsKey(LocalResourceViewer.ResInstance))
             {
@@ -623,7 +623,7 @@ namespace S3PIWrapper.ObjectCloner
             {
                 names.Add(LocalResourceViewer.ResInstance, LocalResourceViewer.ResName);
             }
-            CurrentPackage.ReplaceResource(ee, (IResource)names);
+            CurrentPackage.ReplaceResource(nameMapEntry, (IResource)names);
         }
         #endregion
 
