@@ -29,7 +29,7 @@ namespace S3PIWrapper
 
         private IPackage CurrentPackage = null;
 
-        private string filename, m_filename;
+        private string filename, m_RequestedFilename;
         private bool isDisposed = false;
 
         private bool m_IsXMLTuningImported = false;
@@ -127,7 +127,7 @@ namespace S3PIWrapper
         {
             if (CurrentPackage != null)
             {
-                if ((Filename != "" && Filename != null) || (m_filename != "" && m_filename != null))
+                if ((Filename != "" && Filename != null) || (m_RequestedFilename != "" && m_RequestedFilename != null))
                 {
                     try
                     {
@@ -151,11 +151,11 @@ namespace S3PIWrapper
 
                             return true;
                         }
-                        else if (m_filename != "" && m_filename != null)
+                        else if (m_RequestedFilename != "" && m_RequestedFilename != null)
                         {
                             // Used for a newly created package: Filename is still null, so it is
                             // written straight to the constructor's path.
-                            CurrentPackage.SaveAs(m_filename);
+                            CurrentPackage.SaveAs(m_RequestedFilename);
                             return true;
                         }
                         else
@@ -271,7 +271,7 @@ namespace S3PIWrapper
 
             if (filename != null && filename != "")
             {
-                m_filename = filename;
+                m_RequestedFilename = filename;
 
                 if (System.IO.File.Exists(filename))
                 {

@@ -19,7 +19,7 @@ namespace S3PIWrapper.Assemblies
         private System.Collections.Generic.IList<IResourceIndexEntry> resourceList;
         private IPackage CurrentPackage;
         private string filename;
-        private string m_filename;
+        private string m_RequestedFilename;
 
         [System.Obsolete("ImporterCallback should not be called directrly!", true)]
         public bool ImporterCallback(ref ScriptInfo ScriptInfo, string AssemblyToImport, string ResourceName)
@@ -42,13 +42,13 @@ namespace S3PIWrapper.Assemblies
 
                     FileStream AssemblyStream = new FileStream(AssemblyToImport, FileMode.Open, FileAccess.Read);
 
-                    ScriptResource.ScriptResource rr = new ScriptResource.ScriptResource(0, null);
-                    rr.Assembly = new BinaryReader(AssemblyStream);
-                    ScriptInfo.ScriptResource = rr;
-                    ScriptInfo.AssemblyInfo = new AssemblyInfo(rr.Assembly.ReadBytes(Int32.Parse(rr.Assembly.BaseStream.Length.ToString())));
+                    ScriptResource.ScriptResource scriptResource = new ScriptResource.ScriptResource(0, null);
+                    scriptResource.Assembly = new BinaryReader(AssemblyStream);
+                    ScriptInfo.ScriptResource = scriptResource;
+                    ScriptInfo.AssemblyInfo = new AssemblyInfo(scriptResource.Assembly.ReadBytes(Convert.ToInt32(scriptResource.Assembly.BaseStream.Length)));
                     AssemblyStream.Close();
 
-                    CurrentPackage.AddResource(AssemblyTGIBlock, rr.Stream, true);
+                    CurrentPackage.AddResource(AssemblyTGIBlock, scriptResource.Stream, true);
                     UpdateNameMap(new S3PIWrapper.DataTypes.nmapTGI(ScriptInfo.TGI.Instance), ResourceName);
                     if (!SavePackage())
                     {
@@ -74,20 +74,20 @@ namespace S3PIWrapper.Assemblies
                 {
                     FileStream AssemblyStream = new FileStream(AssemblyToImport, FileMode.Open, FileAccess.Read);
 
-                    ScriptResource.ScriptResource rr = new ScriptResource.ScriptResource(0, null);
-                    rr.Assembly = new BinaryReader(AssemblyStream);
-                    ScriptInfo.ScriptResource = rr;
-                    ScriptInfo.AssemblyInfo = new AssemblyInfo(rr.Assembly.ReadBytes(Int32.Parse(rr.Assembly.BaseStream.Length.ToString())));
+                    ScriptResource.ScriptResource scriptResource = new ScriptResource.ScriptResource(0, null);
+                    scriptResource.Assembly = new BinaryReader(AssemblyStream);
+                    ScriptInfo.ScriptResource = scriptResource;
+                    ScriptInfo.AssemblyInfo = new AssemblyInfo(scriptResource.Assembly.ReadBytes(Convert.ToInt32(scriptResource.Assembly.BaseStream.Length)));
                     AssemblyStream.Close();
 
                     if (!FindResource())
                     {
                         IResourceKey AssemblyTGIBlock = new s3pi.Interfaces.AResource.TGIBlock(0, null, ScriptInfo.TGI.Type, ScriptInfo.TGI.Group, ScriptInfo.TGI.Instance);
-                        CurrentPackage.AddResource(AssemblyTGIBlock, rr.Stream, true);
+                        CurrentPackage.AddResource(AssemblyTGIBlock, scriptResource.Stream, true);
                     }
                     else
                     {
-                        CurrentPackage.ReplaceResource(FoundResource, rr);
+                        CurrentPackage.ReplaceResource(FoundResource, scriptResource);
                     }
                     UpdateNameMap(new S3PIWrapper.DataTypes.nmapTGI(ScriptInfo.TGI.Instance), ResourceName);
                     if (!SavePackage())
@@ -128,9 +128,7 @@ namespace S3PIWrapper.Assemblies
                     return;
                 }
                 this.filename = value;
-                bool ReadWrite;
-                ReadWrite = OpenPackageAsReadWrite;
-                OnPackageFilenameChanged(ReadWrite);
+                OnPackageFilenameChanged(OpenPackageAsReadWrite);
             }
         }
 
@@ -159,7 +157,7 @@ namespace S3PIWrapper.Assemblies
         {
             if (CurrentPackage != null)
             {
-                if ((this.Filename != "" && this.Filename != null) || (m_filename != "" && m_filename != null))
+                if ((this.Filename != "" && this.Filename != null) || (m_RequestedFilename != "" && m_RequestedFilename != null))
                 {
                     try
                     {
@@ -177,9 +175,9 @@ namespace S3PIWrapper.Assemblies
                                 }
                                 return true;
                             }
-                            else if ((m_filename != "" && m_filename != null))
+                            else if ((m_RequestedFilename != "" && m_RequestedFilename != null))
                             {
-                                this.CurrentPackage.SaveAs(m_filename);
+                                this.CurrentPackage.SaveAs(m_RequestedFilename);
                                 return true;
                             }
                             return false;
@@ -370,7 +368,7 @@ namespace S3PIWrapper.Assemblies
                             IResource resource = WrapperDealer.GetResource(0, CurrentPackage, res);
                             if (resource != null)
                             {
-                                AssemblyInfo asseminfo = new AssemblyInfo(((ScriptResource.ScriptResource)resource).Assembly.ReadBytes(Int32.Parse(((ScriptResource.ScriptResource)resource).Assembly.BaseStream.Length.ToString())));
+                                AssemblyInfo asseminfo = new AssemblyInfo(((ScriptResource.ScriptResource)resource).Assembly.ReadBytes(Convert.ToInt32(((ScriptResource.ScriptResource)resource).Assembly.BaseStream.Length)));
                                 ScriptTGIInfo sinfo = new ScriptTGIInfo(new ScriptInfo((ScriptResource.ScriptResource)resource, asseminfo, new AssemblyTGI(res.ResourceGroup, res.Instance)));
                                 FoundResources.Add(sinfo);
                             }
@@ -397,7 +395,7 @@ namespace S3PIWrapper.Assemblies
 
             if (filename != null && filename != "")
             {
-                m_filename = filename;
+                m_RequestedFilename = filename;
                 if (File.Exists(filename))
                 {
                     this.Filename = filename;
@@ -417,9 +415,9 @@ namespace S3PIWrapper.Assemblies
                     {
                         if (this.FoundResource != null)
                         {
-                            ScriptResource.ScriptResource tmp_ScriptResource = new ScriptResource.ScriptResource(0, this.ExtractResource());
-                            AssemblyInfo tmp_AssemblyInfo = new AssemblyInfo(tmp_ScriptResource.Assembly.ReadBytes(Int32.Parse(tmp_ScriptResource.Assembly.BaseStream.Length.ToString())));
-                            m_AssemblyData.ScriptInfo = new ScriptInfo(tmp_ScriptResource, tmp_AssemblyInfo, TGI);
+                            ScriptResource.ScriptResource foundScriptResource = new ScriptResource.ScriptResource(0, this.ExtractResource());
+                            AssemblyInfo foundAssemblyInfo = new AssemblyInfo(foundScriptResource.Assembly.ReadBytes(Convert.ToInt32(foundScriptResource.Assembly.BaseStream.Length)));
+                            m_AssemblyData.ScriptInfo = new ScriptInfo(foundScriptResource, foundAssemblyInfo, TGI);
                             m_AssemblyData.ScriptInfo.ImporterCallBack = new ICaller.ICallBack(this, "ImporterCallback");
                             this.AssemblyData.Add(m_AssemblyData);
                         }
@@ -434,7 +432,7 @@ namespace S3PIWrapper.Assemblies
 
         public AssemblyManager(bool ReadWrite, String filename, Boolean FindAllAssemblies)
         {
-            m_filename = filename;
+            m_RequestedFilename = filename;
             initialize();
             this.OpenPackageAsReadWrite = ReadWrite;
             m_FindAllAssemblies = FindAllAssemblies;

@@ -122,7 +122,7 @@ namespace S3PIWrapper.Assemblies
                 {
                     FileStream fs = new FileStream(exportFilepath, FileMode.Open, FileAccess.Read);
                     BinaryReader br = new BinaryReader(fs);
-                    byte[] existingAssembly = br.ReadBytes(Int32.Parse(br.BaseStream.Length.ToString()));
+                    byte[] existingAssembly = br.ReadBytes(Convert.ToInt32(br.BaseStream.Length));
                     br.Close();
                     AssemblyInfo existingAssemblyInfo = new AssemblyInfo(existingAssembly);
 
@@ -142,7 +142,7 @@ namespace S3PIWrapper.Assemblies
                     Console.Write("Assembly Needs Exporting: " + this.TGI.ToString());
                     try
                     {
-                        byte[] assembly = this.ScriptResource.Assembly.ReadBytes(Int32.Parse(this.ScriptResource.Assembly.BaseStream.Length.ToString()));
+                        byte[] assembly = this.ScriptResource.Assembly.ReadBytes(Convert.ToInt32(this.ScriptResource.Assembly.BaseStream.Length));
                         FileStream fs = new FileStream(exportFilepath, FileMode.Create, FileAccess.Write);
                         BinaryWriter bw = new BinaryWriter(fs);
                         bw.Write(assembly);
