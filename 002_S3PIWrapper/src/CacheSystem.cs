@@ -58,9 +58,9 @@ namespace S3PIWrapper
                 // Only 0xFFFF counts as compressed; every other value is reported as uncompressed.
                 switch (Cached_ResourceCompressed)
                 {
-                    case (UInt16)0x0000:
+                    case 0x0000:
                         return false;
-                    case (UInt16)0xffff:
+                    case 0xffff:
                         return true;
                     default:
                         return false;

@@ -146,8 +146,7 @@ namespace S3PIWrapper
 
         internal static s3pi.Interfaces.AResourceIndexEntry RetrieveResourceName(ref S3PIWrapper.Public_Shared_Data.ResourceEntryType ResourceEntryIndex)
         {
-            s3pi.Interfaces.AResourceIndexEntry tgin = resourceList[ResourceEntryIndex.ResourceIndex] as s3pi.Interfaces.AResourceIndexEntry;
-            return tgin;
+            return resourceList[ResourceEntryIndex.ResourceIndex] as s3pi.Interfaces.AResourceIndexEntry;
         }
 
         /// <summary>

@@ -47,7 +47,7 @@ namespace S3PIWrapper
             {
                 // Matches on type, group and instance together, so a resource of the same instance
                 // under another group is not found.
-                IResourceIndexEntry IE = CurrentPackage.Find(
+                IResourceIndexEntry tuningEntry = CurrentPackage.Find(
                             new string[] { "ResourceType", "ResourceGroup", "Instance" },
                             new TypedValue[] {
                                 new TypedValue(typeof(uint), TGI.Type),
@@ -55,12 +55,12 @@ namespace S3PIWrapper
                                 new TypedValue(typeof(ulong), TGI.Instance)
                             });
 
-                if (IE == null)
+                if (tuningEntry == null)
                 {
                     FoundResource = null;
                     return false;
                 }
-                FoundResource = IE;
+                FoundResource = tuningEntry;
                 // The entry's stream is rewound so a later read starts from the beginning.
                 FoundResource.Stream.Position = 0L;
                 return true;
@@ -97,18 +97,18 @@ namespace S3PIWrapper
         {
             // Looks up the name map by type only, so the first entry of that type is used whatever
             // its group or instance.
-            var IE = CurrentPackage.Find(new string[] { "ResourceType" }, new TypedValue[] { new TypedValue(typeof(uint), TGI.Type) });
-            if (IE == null)
+            var nameMapEntry = CurrentPackage.Find(new string[] { "ResourceType" }, new TypedValue[] { new TypedValue(typeof(uint), TGI.Type) });
+            if (nameMapEntry == null)
             {
                 // A missing name map is created with instance zero and the group of the given key.
                 var key = new AResource.TGIBlock(0, null, TGI.Type, TGI.Group, 0);
-                IE = CurrentPackage.AddResource(key, null, false);
+                nameMapEntry = CurrentPackage.AddResource(key, null, false);
             }
 
-            if (IE == null)
+            if (nameMapEntry == null)
                 return;
 
-            var nmap = WrapperDealer.GetResource(0, CurrentPackage, IE) as IDictionary<ulong, string>;
+            var nmap = WrapperDealer.GetResource(0, CurrentPackage, nameMapEntry) as IDictionary<ulong, string>;
             if (nmap == null)
                 return;
 
@@ -120,7 +120,7 @@ namespace S3PIWrapper
 
             // The edited map must be written back; changing the dictionary alone does not update
             // the package.
-            CurrentPackage.ReplaceResource(IE, (IResource)nmap);
+            CurrentPackage.ReplaceResource(nameMapEntry, (IResource)nmap);
         }
 
         private bool SavePackage()
