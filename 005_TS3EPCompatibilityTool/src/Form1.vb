@@ -1,9 +1,7 @@
 #Region "Imports"
 
-Imports System.ComponentModel
 Imports System.IO
 
-Imports S3PIWrapper
 Imports S3PIWrapper.EPCompatibilityTool
 Imports S3PIWrapper.SimsGameData.DataTypes
 Imports S3PIWrapper.SimsGameData.DataTypes.HelperTypes.KeyHelper
